@@ -199,12 +199,12 @@ Module frmCom
         End If
 
         numBytesRead = 0
-        tStart = Timer
+        tStart = DateAndTime.Timer
 
         'check for receive data OR timeout
         Do While (numBytesRead < (inDataLength) And Not tOut)
             ftDevice.GetRxBytesAvailable(numBytesRead)
-            t = Timer
+            t = DateAndTime.Timer
             ' Timer counts seconds since midnight and wraps to zero. A reading under 2 is
             ' therefore treated as a timeout, because a wait started just before midnight would
             ' otherwise never pass tStart + 2.
@@ -441,13 +441,13 @@ Module frmCom
             ' Indices 0 to 2 select the three stages.
             Select Case index
                 Case 0
-                    outputData(0) = Asc(commands.INPUT_COMMAND_READ_STAGE1)
+                    outputData(0) = commands.INPUT_COMMAND_READ_STAGE_1
                 Case 1
-                    outputData(0) = Asc(commands.INPUT_COMMAND_READ_STAGE2)
+                    outputData(0) = commands.INPUT_COMMAND_READ_STAGE_2
                 Case 2
-                    outputData(0) = Asc(commands.INPUT_COMMAND_READ_STAGE3)
+                    outputData(0) = commands.INPUT_COMMAND_READ_STAGE_3
                 Case Else
-                    outputData(0) = Asc(commands.INPUT_COMMAND_READ_STAGE1)
+                    outputData(0) = commands.INPUT_COMMAND_READ_STAGE_1
                     MsgBox("readStage Error")
             End Select
 
@@ -530,13 +530,13 @@ Module frmCom
 
             Select Case index
                 Case 0
-                    outputData(0) = Asc(commands.INPUT_COMMAND_WRITE_STAGE1)
+                    outputData(0) = commands.INPUT_COMMAND_WRITE_STAGE_1
                 Case 1
-                    outputData(0) = Asc(commands.INPUT_COMMAND_WRITE_STAGE2)
+                    outputData(0) = commands.INPUT_COMMAND_WRITE_STAGE_2
                 Case 2
-                    outputData(0) = Asc(commands.INPUT_COMMAND_WRITE_STAGE3)
+                    outputData(0) = commands.INPUT_COMMAND_WRITE_STAGE_3
                 Case Else
-                    outputData(0) = Asc(commands.INPUT_COMMAND_WRITE_STAGE1)
+                    outputData(0) = commands.INPUT_COMMAND_WRITE_STAGE_1
                     MsgBox("writeStage Error")
             End Select
 
@@ -546,12 +546,12 @@ Module frmCom
 
             Debug.Print("writeStage: command " & CStr(index) & " " & CStr(engineData.stage(index).enable))
 
-            If writeStage And inputData(0) = Asc(commands.INPUT_RESPONSE_READY) Then
+            If writeStage And inputData(0) = commands.INPUT_COMMAND_OK Then
                 i = CInt(index)
                 ' The reply buffer doubles as the outgoing frame. Its READY byte has already been
                 ' checked, so it can be overwritten.
-                inputData(0) = Asc(commands.INPUT_COMMAND_SYNC1)
-                inputData(1) = Asc(commands.INPUT_COMMAND_SYNC2)
+                inputData(0) = commands.INPUT_COMMAND_SYNC_1
+                inputData(1) = commands.INPUT_COMMAND_SYNC_2
 
                 inputData(2) = engineData.stage(i).enable
                 inputData(3) = engineData.stage(i).armType
@@ -621,7 +621,7 @@ Module frmCom
         readExtra = comStatus.ok
 
         If ecuOnline Then
-            outputData(0) = Asc(commands.INPUT_COMMAND_READ_EXTRA)
+            outputData(0) = commands.INPUT_COMMAND_READ_EXTRA
 
             sendReceiveEcuData(outputData, 1, inputData, 14)
 
@@ -658,13 +658,13 @@ Module frmCom
         If ecuOnline Then
             dataChangedFlag = True
 
-            outputData(0) = Asc(commands.INPUT_COMMAND_WRITE_EXTRA)
+            outputData(0) = commands.INPUT_COMMAND_WRITE_EXTRA
             writeExtra = sendReceiveEcuData(outputData, 1, inputData, 1)
 
-            If writeExtra And inputData(0) = Asc(commands.INPUT_RESPONSE_READY) Then
+            If writeExtra And inputData(0) = commands.INPUT_COMMAND_OK Then
 
-                inputData(0) = Asc(commands.INPUT_COMMAND_SYNC1)
-                inputData(1) = Asc(commands.INPUT_COMMAND_SYNC2)
+                inputData(0) = commands.INPUT_COMMAND_SYNC_1
+                inputData(1) = commands.INPUT_COMMAND_SYNC_2
 
                 ' Five 16-bit values sit at bytes 2 to 11 and the tail at 12 and 13. This is the
                 ' same layout readExtra decodes.
@@ -697,13 +697,13 @@ Module frmCom
         If ecuOnline Then
             dataChangedFlag = True
 
-            outputData(0) = Asc(commands.INPUT_COMMAND_WRITE_CONFIG)
+            outputData(0) = commands.INPUT_COMMAND_WRITE_CONFIG
             writeConfig = sendReceiveEcuData(outputData, 1, inputData, 1)
 
-            If writeConfig And inputData(0) = Asc(commands.INPUT_RESPONSE_READY) Then
+            If writeConfig And inputData(0) = commands.INPUT_COMMAND_OK Then
 
-                inputData(0) = Asc(commands.INPUT_COMMAND_SYNC1)
-                inputData(1) = Asc(commands.INPUT_COMMAND_SYNC2)
+                inputData(0) = commands.INPUT_COMMAND_SYNC_1
+                inputData(1) = commands.INPUT_COMMAND_SYNC_2
                 inputData(2) = engineData.controllerType
                 Debug.Print("writeConfig type " & CStr(engineData.controllerType))
                 inputData(3) = engineData.rpmEnable
@@ -813,7 +813,7 @@ Module frmCom
 
         If ecuOnline Then
 
-            outputData(0) = commands.INPUT_COMMAND_READ_REAL_TIME_DATA
+            outputData(0) = commands.INPUT_COMMAND_READ_REALTIME
 
             readRealTime = sendReceiveEcuData(outputData, 1, inputData, 64)
             If readRealTime Then
@@ -940,7 +940,7 @@ Module frmCom
         readConfig = comStatus.ok
 
         If ecuOnline Then
-            outputData(0) = Asc(commands.INPUT_COMMAND_READ_CONFIG)
+            outputData(0) = commands.INPUT_COMMAND_READ_CONFIG
 
             sendReceiveEcuData(outputData, 1, inputData, 80)
 
@@ -1018,7 +1018,7 @@ Module frmCom
             ' The read timeout is raised to 10 s while the unit writes its memory. It is restored
             ' to 1 s right after, whatever the outcome.
             ftStatus = ftDevice.SetTimeouts(10000, 1000)
-            outputData(0) = commands.INPUT_COMMAND_EEPROM_WRITE
+            outputData(0) = commands.INPUT_COMMAND_SAVE_DATA
             sendReceiveEcuData(outputData, 1, inputData, 6)
 
             ftStatus = ftDevice.SetTimeouts(1000, 1000)
@@ -1060,10 +1060,10 @@ Module frmCom
 
         writeDiagnosticMode = sendReceiveEcuData(outputData, 1, inputData, 1)
 
-        If writeDiagnosticMode And inputData(0) = Asc(commands.INPUT_RESPONSE_READY) Then
+        If writeDiagnosticMode And inputData(0) = commands.INPUT_COMMAND_OK Then
 
-            outputData(0) = Asc(commands.INPUT_COMMAND_SYNC1)
-            outputData(1) = Asc(commands.INPUT_COMMAND_SYNC2)
+            outputData(0) = commands.INPUT_COMMAND_SYNC_1
+            outputData(1) = commands.INPUT_COMMAND_SYNC_2
             outputData(2) = command
             outputData(3) = state1
             outputData(4) = state2
@@ -1085,7 +1085,7 @@ Module frmCom
         readDataAcqDirectory = False
 
         If ecuOnline Then
-            outputData(0) = commands.INPUT_COMMAND_READ_DATA_DIRECTORY
+            outputData(0) = commands.INPUT_COMMAND_READ_DATA_ACQ_DIRECTORY
 
             readDataAcqDirectory = sendReceiveEcuData(outputData, 1, inputData, 260)
 
@@ -1111,11 +1111,11 @@ Module frmCom
 
             ' Uses the READY handshake. The page number follows high byte first, so page 300 is
             ' sent as 1 then 44, and the reply is a 260-byte frame holding 256 data bytes.
-            outputData(0) = commands.INPUT_COMMAND_READ_DATA_PAGE
+            outputData(0) = commands.INPUT_COMMAND_READ_DATA_ACQ_PAGE
 
             readDataAcqPage = sendReceiveEcuData(outputData, 1, inputData, 1)
 
-            If readDataAcqPage And inputData(0) = Asc(commands.INPUT_RESPONSE_READY) Then
+            If readDataAcqPage And inputData(0) = commands.INPUT_COMMAND_OK Then
                 outputData(0) = HighByteUI(page)
                 outputData(1) = LowByteUI(page)
                 readDataAcqPage = sendReceiveEcuData(outputData, 2, inputData, 260)

@@ -974,7 +974,7 @@ Public Class frmConfig
         ' write. setupEnables runs either way.
         If newValue <> engineData.tpsEnable Then
             engineData.tpsEnable = newValue
-            writeConfig()
+            com.writeConfig()
         End If
         setupEnables()
 
@@ -994,7 +994,7 @@ Public Class frmConfig
         End If
         If newValue <> engineData.rpmEnable Then
             engineData.rpmEnable = newValue
-            writeConfig()
+            com.writeConfig()
         End If
         setupEnables()
 
@@ -1013,7 +1013,7 @@ Public Class frmConfig
         End If
         If newValue <> engineData.speedEnable Then
             engineData.speedEnable = newValue
-            writeConfig()
+            com.writeConfig()
         End If
         setupEnables()
 
@@ -1032,7 +1032,7 @@ Public Class frmConfig
         End If
         If newValue <> engineData.lambdaEnable Then
             engineData.lambdaEnable = newValue
-            writeConfig()
+            com.writeConfig()
         End If
         setupEnables()
 
@@ -1051,7 +1051,7 @@ Public Class frmConfig
         End If
         If newValue <> engineData.mapEnable Then
             engineData.mapEnable = newValue
-            writeConfig()
+            com.writeConfig()
         End If
         setupEnables()
 
@@ -1270,7 +1270,7 @@ Public Class frmConfig
         ' rather than the typed one.
         If changeFlag = True Then
             loadData()
-            writeConfig()
+            com.writeConfig()
         End If
 
     End Sub
@@ -1313,7 +1313,7 @@ Public Class frmConfig
         End Select
         If changeFlag = True Then
             loadData()
-            writeConfig()
+            com.writeConfig()
         End If
     End Sub
     Private Sub tpsTextLostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -1362,7 +1362,7 @@ Public Class frmConfig
         End Select
         If changeFlag = True Then
             loadData()
-            writeConfig()
+            com.writeConfig()
         End If
     End Sub
     Private Sub mapTextLostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -1413,7 +1413,7 @@ Public Class frmConfig
         End Select
         If changeFlag = True Then
             loadData()
-            writeConfig()
+            com.writeConfig()
         End If
     End Sub
     Private Sub lambdaTextLostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -1463,7 +1463,7 @@ Public Class frmConfig
         End Select
         If changeFlag = True Then
             loadData()
-            writeConfig()
+            com.writeConfig()
         End If
     End Sub
 
@@ -1514,7 +1514,7 @@ Public Class frmConfig
         End Select
         If changeFlag = True Then
             loadData()
-            writeConfig()
+            com.writeConfig()
         End If
 
 
@@ -1533,7 +1533,7 @@ Public Class frmConfig
         If engineData.speedUnits <> unitsCode Then
 
             engineData.speedUnits = unitsCode
-            writeConfig()
+            com.writeConfig()
             updateUnits()
         End If
     End Sub
@@ -1544,7 +1544,7 @@ Public Class frmConfig
         End If
         ' pickRpmMultFactor stores the new index in engineData and reports whether it changed.
         If pickRpmMultFactor() = True Then
-            writeConfig()
+            com.writeConfig()
         End If
 
     End Sub
@@ -1553,7 +1553,7 @@ Public Class frmConfig
             Exit Sub
         End If
         If pickLambdaFuelTypeFactor() = True Then
-            writeConfig()
+            com.writeConfig()
         End If
 
     End Sub
@@ -1629,7 +1629,7 @@ Public Class frmConfig
             ' Order matters. fixLambda needs the new lambdaUnits, and loadData then formats the
             ' ranges from the converted values.
             fixLambda()
-            writeConfig()
+            com.writeConfig()
             loadData()
             updateUnits()
         End If
@@ -1651,7 +1651,7 @@ Public Class frmConfig
             ' controllerType is the combo index. frmMain.setupControllerType runs only after the
             ' write.
             engineData.controllerType = unitsCode
-            writeConfig()
+            com.writeConfig()
             frmMain.setupControllerType()
         End If
 
@@ -1708,7 +1708,7 @@ Public Class frmConfig
             ' correctMap scales are therefore the ones pickMapCalValues leaves.
             pickMapCalValues(engineData.mapType, engineData.mapUnits)
             correctMap()
-            writeConfig()
+            com.writeConfig()
             setupMapRanges()
             loadData()
             updateUnits()
@@ -1735,7 +1735,7 @@ Public Class frmConfig
             ' values.
             engineData.mapType = unitsCode
             pickMapCalValues(engineData.mapType, engineData.mapUnits)
-            writeConfig()
+            com.writeConfig()
             setupMapRanges()
             loadData()
             updateUnits()
@@ -1842,7 +1842,7 @@ Public Class frmConfig
             ' The stored EGT values are not rescaled. loadData shows them again through
             ' ecuUnitsToTemperature under the new unit code.
             engineData.egtUnits = unitsCode
-            writeConfig()
+            com.writeConfig()
             loadData()
             updateUnits()
         End If

@@ -75,11 +75,11 @@ Public Class frmMsg
         Next
 
         Select Case myMessageType
-            Case myMsgBoxType.ERR
+            Case myMsgBoxType.Critical
                 System.Media.SystemSounds.Asterisk.Play()
                 myButton(0).Text = "Ok"
                 myButton(0).Visible = True
-            Case myMsgBoxType.STOP
+            Case myMsgBoxType.Ok
                 myButton(0).Text = "Ok"
                 myButton(0).Visible = True
             Case myMsgBoxType.YESNO
