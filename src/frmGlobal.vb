@@ -296,11 +296,11 @@ Module frmGlobal
 
         ecuOnline = False
 
-        ' Bound 2 gives three stages, 0 to 2. Each stage gets six ramp points, indices 0 to 5.
+        ' Bound 2 gives three stages, 0 to 2. Each stage gets 21 ramp points, indices 0 to 20.
         ReDim engineData.stage(2)
         For i = 0 To UBound(engineData.stage)
-            ReDim engineData.stage(i).percentArray(5)
-            ReDim engineData.stage(i).rampArray(5)
+            ReDim engineData.stage(i).percentArray(20)
+            ReDim engineData.stage(i).rampArray(20)
 
             With engineData.stage(i)
                 .enable = False                                         'the solenoid is not enabled
@@ -316,8 +316,8 @@ Module frmGlobal
                 .armType = ARM_TYPE_ARM                                'do default = arm this stage
 
                 For j = 0 To UBound(.percentArray)
-                    ' The points are 0, 5, 10, 15, 20 and 25 percent, stored as 0 to 250. The ramp
-                    ' values are 1000 to 2250 in steps of 250.
+                    ' The points are 0 to 100 percent in steps of 5, stored as 0 to 1000. The ramp
+                    ' values are 1000 to 6000 in steps of 250.
                     .percentArray(j) = percentToEcuUnits(j * 5)
                     .rampArray(j) = 1000 + j * 250                       'set the ramp values
                 Next
@@ -567,9 +567,7 @@ Module frmGlobal
         engineData.egtUnits = 0
         engineData.egtRangeHigh = temperatureToEcuUnits(2100)
         engineData.egtRangeLow = temperatureToEcuUnits(100)
-        ' This line replaces the range value set by temperatureToEcuUnits(100) two lines up, so
-        ' egtRangeLow leaves here holding timeToEcuUnits(0.2), which is 20.
-        engineData.egtRangeLow = timeToEcuUnits(0.2)
+        engineData.egtTimeOut = timeToEcuUnits(0.2)
     End Sub
 
     Public Sub updateUnitStrings()            'used to convert from one units to another

@@ -169,6 +169,8 @@ Public Class frmStage
         ReDim Me.graphData.yGrid(dataLength), Me.graphData.yGridRaw(dataLength)
         ReDim Me.graphData.xCursor(1), Me.graphData.xCursorRaw(1)
         ReDim Me.graphData.yCursor(1), Me.graphData.yCursorRaw(1)
+        ' DrawGraph draws nothing until initGraphData has scaled the points.
+        Me.graphData.xData(0) = Single.NaN
 
         undoClear()
 

@@ -5,7 +5,8 @@
 '   readings.bin  the 64-byte live readings frame as sent, read again at every poll
 '   datalog.bin   the 256-byte log directory, then 256-byte pages
 '   flash.bin     the flash image that a firmware update writes, each record at its address
-' The folder is TELLETRA_UNIT_DIR, or the working directory when it is not set.
+' The folder is TELLETRA_UNIT_DIR, or the working directory when it is not set; while it does not
+' exist, the controller is unplugged.
 Namespace FTD2XX_NET
     Friend Class Controller
 
@@ -34,10 +35,15 @@ Namespace FTD2XX_NET
         ''' One unit for each folder: reopening the port finds the same unit, with what it was sent.
         ''' </summary>
         Public Shared Function Attach() As Controller
-            Dim unitFolder As String = Environment.GetEnvironmentVariable("TELLETRA_UNIT_DIR")
-            If String.IsNullOrEmpty(unitFolder) Then unitFolder = Directory.GetCurrentDirectory()
+            Dim unitFolder As String = Controller.UnitFolder()
             If current Is Nothing OrElse current.folder <> unitFolder Then current = New Controller(unitFolder)
             Return current
+        End Function
+
+        Public Shared Function UnitFolder() As String
+            Dim folder As String = Environment.GetEnvironmentVariable("TELLETRA_UNIT_DIR")
+            If String.IsNullOrEmpty(folder) Then folder = Directory.GetCurrentDirectory()
+            Return folder
         End Function
 
         Private Sub New(ByVal unitFolder As String)

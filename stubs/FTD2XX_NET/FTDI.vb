@@ -51,18 +51,19 @@ Namespace FTD2XX_NET
             Return FT_STATUS.FT_OK
         End Function
 
+        ' The controller is plugged in while its unit folder exists.
         Public Function GetNumberOfDevices(ByRef count As UInteger) As FT_STATUS
-            count = 1
+            count = If(Directory.Exists(Controller.UnitFolder()), 1UI, 0UI)
             Return FT_STATUS.FT_OK
         End Function
 
         Public Function GetDeviceList(ByVal list() As FT_DEVICE_INFO_NODE) As FT_STATUS
-            list(0) = New FT_DEVICE_INFO_NODE With {.Description = DEVICE_DESCRIPTION, .LocId = DEVICE_LOCATION}
+            If list.Length > 0 Then list(0) = New FT_DEVICE_INFO_NODE With {.Description = DEVICE_DESCRIPTION, .LocId = DEVICE_LOCATION}
             Return FT_STATUS.FT_OK
         End Function
 
         Public Function OpenByLocation(ByVal location As UInteger) As FT_STATUS
-            If location <> DEVICE_LOCATION Then Return FT_STATUS.FT_DEVICE_NOT_OPENED
+            If location <> DEVICE_LOCATION Or Not Directory.Exists(Controller.UnitFolder()) Then Return FT_STATUS.FT_DEVICE_NOT_OPENED
             unit = Controller.Attach()
             Return FT_STATUS.FT_OK
         End Function
