@@ -8,7 +8,7 @@ Imports System.Threading
 ''' Runs the program on one thread, as the program itself does, and answers its dialogs as a user
 ''' would.
 ''' </summary>
-Public Module Ui
+Module Ui
 
     Private ReadOnly work As New BlockingCollection(Of Action)
     Private ReadOnly formsThread As Thread = StartFormsThread()
@@ -54,7 +54,7 @@ Public Module Ui
 
     Public ReadOnly Property Main As frmMain
         Get
-            Return Global.telletra.My.MyProject.Forms.frmMain
+            Return Forms.frmMain
         End Get
     End Property
 
@@ -63,12 +63,73 @@ Public Module Ui
     ''' the main window as the program does at start.
     ''' </summary>
     Public Function Start(ByVal unit As String, ByVal ParamArray replies() As Object) As List(Of String)
-        dataChangedFlag = False
-        Main.Close()
-        Global.telletra.My.MyProject.Forms.frmMain = Nothing
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", NewFolder())
         Environment.SetEnvironmentVariable("TELLETRA_UNIT_DIR", unit)
+        Return Restart(replies)
+    End Function
+
+    ''' <summary>
+    ''' Closes the main window, offering no save, and opens it again with the same controller and
+    ''' window layout.
+    ''' </summary>
+    Public Function Restart(ByVal ParamArray replies() As Object) As List(Of String)
+        dataChangedFlag = False
+        CloseMain()
         Return Answering(Sub() Main.Show(), replies)
     End Function
+
+    ''' <summary>
+    ''' Closes the main window as File > Exit does. The program ends with it; here its live
+    ''' readings timer has to be stopped.
+    ''' </summary>
+    Public Sub CloseMain()
+        Dim closing As frmMain = Main
+        closing.Close()
+        closing.myTimer.Enabled = False
+        Forms.frmMain = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' A controller holding the program's defaults, as changed by configure, in its memory.
+    ''' </summary>
+    Public Function DefaultUnit(Optional ByVal configure As Action = Nothing) As String
+        Dim unit As String = Path.Combine(NewFolder(), "unit")
+        Start(unit, "Yes", "Ok")
+        If configure IsNot Nothing Then configure()
+        Directory.CreateDirectory(unit)
+        findTheEcu(False)
+        com.writeConfig()
+        For stage As Byte = 0 To 2
+            com.writeStage(stage)
+        Next
+        writeExtra()
+        Answering(Sub() saveData(), "Ok")
+        Return unit
+    End Function
+
+    ''' <summary>
+    ''' The same controller after a power cycle: a new unit with the memory the old one saved.
+    ''' </summary>
+    Public Function PowerCycled(ByVal unit As String) As String
+        Dim cycled As String = NewFolder()
+        File.Copy(Path.Combine(unit, "memory.bin"), Path.Combine(cycled, "memory.bin"))
+        Return cycled
+    End Function
+
+    ''' <summary>
+    ''' Gives the unit a readings frame with the given bytes, as index and value pairs.
+    ''' </summary>
+    Public Sub Readings(ByVal unit As String, ByVal ParamArray indexAndValue() As Integer)
+        Dim frame(63) As Byte
+        frame(0) = Asc("P")
+        frame(1) = Asc("E")
+        frame(62) = Asc("E")
+        frame(63) = Asc("P")
+        For i As Integer = 0 To UBound(indexAndValue) Step 2
+            frame(indexAndValue(i)) = CByte(indexAndValue(i + 1))
+        Next
+        File.WriteAllBytes(Path.Combine(unit, "readings.bin"), frame)
+    End Sub
 
     ''' <summary>
     ''' Runs action and answers each modal window it opens with the next reply: the text of the
@@ -166,7 +227,27 @@ Public Module Ui
     ''' </summary>
     Public Sub Type(ByVal box As TextBox, ByVal text As String)
         box.Text = text
-        GetType(Control).GetMethod("OnLostFocus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {EventArgs.Empty})
+        Raise(box, "OnLostFocus", EventArgs.Empty)
     End Sub
+
+    ''' <summary>
+    ''' Raises an input event of a control, such as OnMouseDown, as Windows Forms does.
+    ''' </summary>
+    Public Sub Raise(ByVal target As Control, ByVal handler As String, ByVal e As EventArgs)
+        GetType(Control).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {e})
+    End Sub
+
+    ''' <summary>
+    ''' A button of the main window's tool bars, by its text on one line.
+    ''' </summary>
+    Public Function Tool(ByVal text As String) As ToolStripItem
+        Return Controls(Of ToolStrip)(Main).SelectMany(Function(bar) bar.Items.Cast(Of ToolStripItem)()).First(Function(item) item.Text.Replace(vbCrLf, " ").Contains(text))
+    End Function
+
+    Public ReadOnly Property Forms As Global.telletra.My.MyProject.MyForms
+        Get
+            Return Global.telletra.My.MyProject.Forms
+        End Get
+    End Property
 
 End Module
