@@ -152,7 +152,10 @@ Module Ui
                                                    shown.Add("unexpected")
                                                    dialog.Close()
                                                Else
-                                                   Reply(dialog, pending.Dequeue())
+                                                   ' Replied from the window's message loop: a tick does not run while
+                                                   ' another is still running, so a window the reply opens is answered too.
+                                                   Dim answer As Object = pending.Dequeue()
+                                                   dialog.BeginInvoke(New Action(Sub() Reply(dialog, answer)))
                                                End If
                                            End If
                                        Next

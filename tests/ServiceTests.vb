@@ -1,0 +1,128 @@
+Public Class ServiceTests
+
+    <Fact>
+    Public Sub DiagnosticsFireEachSolenoidWhileHeldAboveTwoThousandRpm()
+        Ui.Run(Sub()
+                   Dim unit As String = DefaultUnit()
+                   Readings(unit, 2, 3, 3, 232)
+                   Start(unit, "Yes", "Ok")
+                   Dim outputs As New List(Of String)
+
+                   Answering(Sub() Menu("Controller", "Solenoid Diagnostics").PerformClick(),
+                             New Action(Of Form)(Sub(window)
+                                                     Dim diagnostics As frmDiagnostics = CType(window, frmDiagnostics)
+                                                     WaitFor(Function() realTimeData.rpm.cal = 1000)
+                                                     outputs.Add("1000 rpm: " & diagnostics.Button1.Enabled & " " & diagnostics.Button2.Enabled)
+                                                     Readings(unit, 2, 11, 3, 184)
+                                                     WaitFor(Function() diagnostics.Button1.Enabled)
+                                                     For Each button As Button In {diagnostics.Button1, diagnostics.Button2}
+                                                         Raise(button, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))
+                                                         WaitFor(Function() realTimeData.solenoidDigitalOut.Contains(1))
+                                                         outputs.Add(String.Join(" ", realTimeData.solenoidDigitalOut.Take(2)))
+                                                         Raise(button, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))
+                                                         WaitFor(Function() Not realTimeData.solenoidDigitalOut.Contains(1))
+                                                         outputs.Add(String.Join(" ", realTimeData.solenoidDigitalOut.Take(2)))
+                                                     Next
+                                                     Press(diagnostics, "Exit")
+                                                 End Sub))
+
+                   Assert.Equal({"1000 rpm: False False", "1 0", "0 0", "0 1", "0 0"}, outputs)
+               End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' A firmware file: the "PE " signature, records from offset 100, an end record and padding.
+    ''' </summary>
+    Private Shared Function FirmwareFile(ByVal signature As String) As String
+        Dim firmware As New List(Of Byte)(Text.Encoding.ASCII.GetBytes(signature))
+        firmware.AddRange(New Byte(99 - firmware.Count) {})
+        firmware.AddRange({&H0, &H2, 2, 0, 0, 0, &H11, &H22, &H33, &H44})
+        firmware.AddRange({&H10, &H2, 1, 0, 0, 0, &H55, &H66})
+        firmware.AddRange(New Byte(21) {})
+        Dim fileName As String = Path.Combine(NewFolder(), "update.nxb")
+        File.WriteAllBytes(fileName, firmware.ToArray())
+        Return fileName
+    End Function
+
+    ''' <summary>
+    ''' Help > Update Firmware with the file chosen through Browse; returns what the window told.
+    ''' </summary>
+    Private Shared Function Update(ByVal firmware As String) As String
+        Dim info As String = Nothing
+        Answering(Sub() Menu("Help", "Update Firmware").PerformClick(),
+                  New Action(Of Form)(Sub(load)
+                                          Press(load, "Browse")
+                                          Press(load, "Update Firmware")
+                                          info = Controls(Of TextBox)(load).First(Function(box) box.Multiline).Text
+                                          load.Close()
+                                      End Sub), firmware, "Yes")
+        Return info
+    End Function
+
+    <Fact>
+    Public Sub AFirmwareFileReachesTheFlashAndTheControllerReboots()
+        Ui.Run(Sub()
+                   Dim unit As String = DefaultUnit()
+                   Start(unit, "Yes", "Ok")
+
+                   Assert.Contains("Upload Success!", Update(FirmwareFile("PE ")))
+
+                   Dim flash() As Byte = File.ReadAllBytes(Path.Combine(unit, "flash.bin"))
+                   Assert.Equal(New Byte() {&H11, &H22, &H33, &H44}, flash.Skip(&H200).Take(4))
+                   Assert.Equal(New Byte() {&H55, &H66}, flash.Skip(&H210).Take(2))
+                   findTheEcu(False)
+                   Assert.True(ecuOnline)
+                   Assert.False(ecuInBootModeFlag)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AFileWithoutTheSignatureSendsNothing()
+        Ui.Run(Sub()
+                   Dim unit As String = DefaultUnit()
+                   Start(unit, "Yes", "Ok")
+
+                   Assert.Contains("Binary File Error", Update(FirmwareFile("XE ")))
+
+                   Assert.False(File.Exists(Path.Combine(unit, "flash.bin")))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TheLastLoggedRunIsWrittenAsCsv()
+        Ui.Run(Sub()
+                   ' Page 0 is erased; the run's start marker is page 1, its data pages 2 and 3,
+                   ' its end markers pages 4 and 5, and the directory points at the erased page 6.
+                   Dim log As New List(Of Byte)({0, 6})
+                   log.AddRange(Enumerable.Repeat(CByte(255), 254 + 256))
+                   log.AddRange(Enumerable.Repeat(CByte(85), 256))
+                   For dataSet As Integer = 0 To 15
+                       ' Each set comes 375 ticks (1 ms) after the one before, and runs at 100 rpm more.
+                       Dim ticks As Integer = 1000 + 375 * dataSet
+                       Dim record(31) As Byte
+                       record(0) = CByte(ticks \ 256)
+                       record(1) = CByte(ticks Mod 256)
+                       record(3) = CByte(100 * dataSet Mod 256)
+                       record(2) = CByte(100 * dataSet \ 256)
+                       log.AddRange(record)
+                   Next
+                   log.AddRange(Enumerable.Repeat(CByte(170), 256))
+                   log.AddRange(Enumerable.Repeat(CByte(85), 256))
+                   Dim unit As String = DefaultUnit()
+                   File.WriteAllBytes(Path.Combine(unit, "datalog.bin"), log.ToArray())
+                   Start(unit, "Yes", "Ok")
+                   Menu("Help", "Data Acquisition").PerformClick()
+                   Dim csv As String = Path.Combine(NewFolder(), "run.csv")
+
+                   Assert.Equal({"Save As", "File Transfer Success!"}, Answering(Sub() Forms.frmDataAcq.Button1.PerformClick(), csv, "Ok"))
+
+                   Dim lines() As String = File.ReadAllLines(csv)
+                   Assert.Equal(17, lines.Length)
+                   Assert.StartsWith("Time,Rpm,Speed,", lines(0))
+                   Assert.Equal(18, lines(1).Split(","c).Length)
+                   Assert.Equal(Enumerable.Range(0, 16).Select(Function(i) (i / 1000).ToString("0.000") & "," & 100 * i),
+                                lines.Skip(1).Select(Function(line) String.Join(",", line.Split(","c).Take(2))))
+               End Sub)
+    End Sub
+
+End Class
