@@ -10,6 +10,57 @@ Public Class StartTests
                                 Controls(Of MenuStrip)(Main).First().Items.Cast(Of ToolStripItem)().Select(Function(item) item.Text.Replace("&", "")))
                    Assert.Equal("Offline", Status()(0).Text.Trim())
                    Assert.False(Menu("Help", "Data Acquisition").Visible)
+                   Assert.False(Menu("Help", "Extra").Visible)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub HelpAboutShowsTheAboutBox()
+        Ui.Run(Sub()
+                   Start(Path.Combine(NewFolder(), "unplugged"), "Yes", "Ok")
+                   Dim about As String = Nothing
+
+                   Answering(Sub() Menu("Help", "About").PerformClick(),
+                             New Action(Of Form)(Sub(window)
+                                                     about = String.Join(" ", Controls(Of Label)(window).Select(Function(label) label.Text))
+                                                     Press(window, "Ok")
+                                                 End Sub))
+
+                   Assert.Equal("Maximizer 4" & vbCrLf & vbCrLf & "Version 1.10.00", about)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TheWindowLayoutIsRestoredAtTheNextStart()
+        Ui.Run(Sub()
+                   Start(Path.Combine(NewFolder(), "unplugged"), "Yes", "Ok")
+                   Main.Left = 77
+                   Menu("Tuning/Configuration", "Input Config").PerformClick()
+
+                   CloseMain()
+                   ReDim saveWindow(NUMBER_OF_WINDOWS)
+                   Answering(Sub() Main.Show(), "Yes", "Ok")
+
+                   Assert.Equal(77, Main.Left)
+                   Assert.True(Forms.frmConfig.Visible)
+                   Assert.False(Forms.frmData.Visible)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AConfigFileWithAnotherHeaderLeavesTheLayoutAlone()
+        Ui.Run(Sub()
+                   Start(Path.Combine(NewFolder(), "unplugged"), "Yes", "Ok")
+                   Using w As New BinaryWriter(File.Create(iniDirectory & "\" & CFG_FILE_NAME))
+                       For Each value As Integer In {1, 9, 0, 1, 0, 5, 5, 5, 5}
+                           w.Write(value)
+                       Next
+                   End Using
+                   saveWindow(0).left = 55
+
+                   Main.ReadConfigFile()
+
+                   Assert.Equal(55, saveWindow(0).left)
                End Sub)
     End Sub
 
