@@ -59,22 +59,15 @@ Module Ui
     End Property
 
     ''' <summary>
-    ''' Closes what the test before left open, plugs in the controller of the unit folder and opens
-    ''' the main window as the program does at start.
+    ''' Closes what the test before left open, offering no save, plugs in the controller of the
+    ''' unit folder and opens the main window as the program does at start.
     ''' </summary>
     Public Function Start(ByVal unit As String, ByVal ParamArray replies() As Object) As List(Of String)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", NewFolder())
         Environment.SetEnvironmentVariable("TELLETRA_UNIT_DIR", unit)
-        Return Restart(replies)
-    End Function
-
-    ''' <summary>
-    ''' Closes the main window, offering no save, and opens it again with the same controller and
-    ''' window layout.
-    ''' </summary>
-    Public Function Restart(ByVal ParamArray replies() As Object) As List(Of String)
         dataChangedFlag = False
         CloseMain()
+        ReDim saveWindow(NUMBER_OF_WINDOWS)
         Return Answering(Sub() Main.Show(), replies)
     End Function
 
