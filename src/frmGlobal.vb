@@ -306,7 +306,7 @@ Module frmGlobal
                 .enable = False                                         'the solenoid is not enabled
                 .solenoidFreqType = 5                                   'set the default to 20 hz
                 .rampType = RAMP_TYPE_RPM                               'not used yet, set the ramp type to rpm
-                .firstGearEnable = True                                 'set the first gear default to on
+                .firstGearEnable = 1                                    'set the first gear default to on
                 .firstGearRpm = 4000                                    'set the default first gear rpm
                 .firstGearRpmDrop = 500                                 'set the rpm drop
                 .firstGearResetType = FIRST_GEAR_RESET_POWER_ON         'set the first gear reset type to power on
@@ -741,7 +741,9 @@ Module frmGlobal
     End Sub
 
     Public Sub resetConfig()                            'reset the config information
-
+        ' The config file holds these two after the window records.
+        startUpDirectory = My.Application.Info.DirectoryPath
+        firmwareUpdateFileName = ""
     End Sub
 
     ''' <summary>

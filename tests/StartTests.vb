@@ -48,19 +48,28 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub AConfigFileWithAnotherHeaderLeavesTheLayoutAlone()
+    Public Sub AConfigFileWithAnotherHeaderIsIgnoredAndACutOneResetsTheLayout()
         Ui.Run(Sub()
                    Start(Path.Combine(NewFolder(), "unplugged"), "Yes", "Ok")
-                   Using w As New BinaryWriter(File.Create(iniDirectory & "\" & CFG_FILE_NAME))
-                       For Each value As Integer In {1, 9, 0, 1, 0, 5, 5, 5, 5}
-                           w.Write(value)
-                       Next
-                   End Using
+                   Dim configFile As String = iniDirectory & "\" & CFG_FILE_NAME
+                   Dim writeHeader = Sub(minor As Integer)
+                                         Using w As New BinaryWriter(File.Create(configFile))
+                                             For Each value As Integer In {1, minor, 0, 1, 0, 5, 5, 5, 5}
+                                                 w.Write(value)
+                                             Next
+                                         End Using
+                                     End Sub
                    saveWindow(0).left = 55
+                   firmwareUpdateFileName = "update.nxb"
 
+                   writeHeader(9)
                    Main.ReadConfigFile()
-
                    Assert.Equal(55, saveWindow(0).left)
+
+                   writeHeader(10)
+                   Main.ReadConfigFile()
+                   Assert.Equal(10, saveWindow(0).left)
+                   Assert.Equal("", firmwareUpdateFileName)
                End Sub)
     End Sub
 

@@ -32,6 +32,7 @@ Public Class TuningTests
                    Menu("Tuning/Configuration", "Stage 2").PerformClick()
                    Dim stage As frmStage = Main.frmStageTwo
                    Assert.True(stage.Visible)
+                   Assert.False(dataChangedFlag)
 
                    stage.stageEnable.Checked = True
                    stage.firstGearCheck.Checked = False
