@@ -39,10 +39,12 @@ Public Class TuningTests
                    stage.armCombo.SelectedIndex = ARM_TYPE_DISARM
                    Type(Box(stage.rampFrame, 3), "5000")
                    stage.ResetButton.PerformClick()
-                   ' Drag point 10, at 50 %, up a tenth of the plot's height to 60 %.
+                   ' Hover over point 10, at 50 %, then drag it up a tenth of the plot's height to 60 %.
                    Dim graph As frmStage.Graph2DType = CType(GetType(frmStage).GetField("graphData", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(stage), frmStage.Graph2DType)
                    Dim x As Integer = CInt(graph.xData(10))
                    Dim y As Integer = CInt(graph.yData(10))
+                   Raise(stage, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, x, y, 0))
+                   Assert.Equal("RPM 3000" & vbCrLf & " Percent 50.0", stage.infoLabel3.Text)
                    Raise(stage, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
                    Raise(stage, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, x, y - graph.windowHeight \ 10, 0))
                    Raise(stage, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, x, y - graph.windowHeight \ 10, 0))
