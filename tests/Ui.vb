@@ -14,8 +14,6 @@ Module Ui
     Private ReadOnly formsThread As Thread = StartFormsThread()
 
     Private Function StartFormsThread() As Thread
-        ' The program keeps its window layout under the user's application data.
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", NewFolder())
         Dim thread As New Thread(Sub()
                                      For Each item As Action In work.GetConsumingEnumerable()
                                          item()
@@ -63,6 +61,7 @@ Module Ui
     ''' unit folder and opens the main window as the program does at start.
     ''' </summary>
     Public Function Start(ByVal unit As String, ByVal ParamArray replies() As Object) As List(Of String)
+        ' The program keeps its window layout under the user's application data.
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", NewFolder())
         Environment.SetEnvironmentVariable("TELLETRA_UNIT_DIR", unit)
         dataChangedFlag = False
