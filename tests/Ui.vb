@@ -159,9 +159,9 @@ Module Ui
     End Function
 
     Private Sub Reply(ByVal dialog As Form, ByVal answer As Object)
-        Dim work As Action(Of Form) = TryCast(answer, Action(Of Form))
-        If work IsNot Nothing Then
-            work(dialog)
+        Dim worker As Action(Of Form) = TryCast(answer, Action(Of Form))
+        If worker IsNot Nothing Then
+            worker(dialog)
             Return
         End If
         Dim fileName As ComboBox = Controls(Of ComboBox)(dialog).FirstOrDefault(Function(box) box.DropDownStyle = ComboBoxStyle.DropDown)

@@ -35,8 +35,8 @@ Namespace FTD2XX_NET
             Public LocId As UInteger
         End Class
 
-        Public Const DEVICE_DESCRIPTION As String = "Maximizer 4"
-        Public Const DEVICE_LOCATION As UInteger = &H21
+        Private Const DEVICE_DESCRIPTION As String = "Maximizer 4"
+        Private Const DEVICE_LOCATION As UInteger = &H21
 
         Private unit As Controller
 
