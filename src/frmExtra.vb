@@ -92,9 +92,9 @@ Public Class frmExtra
 
         Me.WindowState = saveWindow(windowNumber).windowState
 
-        Me.Visible = True
-
         loadData()
+
+        Me.Visible = True
     End Sub
 
     Public Sub loadData()

@@ -98,16 +98,20 @@ Public Class TuningTests
     End Sub
 
     <Fact>
-    Public Sub AnExtraValueReachesTheController()
+    Public Sub TheExtraWindowShowsTheControllersValuesAndSendsAnEditedOne()
         Ui.Run(Sub()
-                   Start(DefaultUnit(), "Yes", "Ok")
+                   Dim values() As Short = {1500, -250, 300, 4000, 12345}
+                   Start(DefaultUnit(Sub() engineData.siExtraS = CType(values.Clone(), Short())), "Yes", "Ok")
                    Menu("Help", "Extra").PerformClick()
+                   Application.DoEvents()
 
+                   Assert.Equal(values.Select(Function(value) value.ToString()), Enumerable.Range(0, 5).Select(Function(i) Box(Forms.frmExtra, i).Text))
+                   Assert.False(dataChangedFlag)
                    Type(Box(Forms.frmExtra, 2), "-345")
 
-                   engineData.siExtraS(2) = 0
+                   ReDim engineData.siExtraS(4)
                    Assert.Equal(comStatus.ok, readExtra())
-                   Assert.Equal(-345, engineData.siExtraS(2))
+                   Assert.Equal(New Short() {1500, -250, -345, 4000, 12345}, engineData.siExtraS)
                End Sub)
     End Sub
 
