@@ -89,39 +89,46 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub TheLastLoggedRunIsWrittenAsCsv()
+    Public Sub TheLastLoggedRunAndTheRunBeforeItAreWrittenAsCsv()
         Ui.Run(Sub()
-                   ' Page 0 is erased; the run's start marker is page 1, its data pages 2 and 3,
-                   ' its end markers pages 4 and 5, and the directory points at the erased page 6.
-                   Dim log As New List(Of Byte)({0, 6})
+                   ' Page 0 is erased; runs of 8 and 16 data sets fill pages 1 to 7, each a start page
+                   ' of 85s, its data pages and an end page of 170s; page 8 starts the next run, and the
+                   ' directory points at the erased page 9.
+                   Dim log As New List(Of Byte)({0, 9})
                    log.AddRange(Enumerable.Repeat(CByte(255), 254 + 256))
-                   log.AddRange(Enumerable.Repeat(CByte(85), 256))
-                   For dataSet As Integer = 0 To 15
-                       ' Each set comes 375 ticks (1 ms) after the one before, and runs at 100 rpm more.
-                       Dim ticks As Integer = 1000 + 375 * dataSet
-                       Dim record(31) As Byte
-                       record(0) = CByte(ticks \ 256)
-                       record(1) = CByte(ticks Mod 256)
-                       record(3) = CByte(100 * dataSet Mod 256)
-                       record(2) = CByte(100 * dataSet \ 256)
-                       log.AddRange(record)
+                   For Each dataSets As Integer In {8, 16}
+                       log.AddRange(Enumerable.Repeat(CByte(85), 256))
+                       For dataSet As Integer = 0 To dataSets - 1
+                           ' Each set comes 375 ticks (1 ms) after the one before, and runs at 100 rpm more.
+                           Dim ticks As Integer = 1000 + 375 * dataSet
+                           Dim record(31) As Byte
+                           record(0) = CByte(ticks \ 256)
+                           record(1) = CByte(ticks Mod 256)
+                           record(3) = CByte(100 * dataSet Mod 256)
+                           record(2) = CByte(100 * dataSet \ 256)
+                           log.AddRange(record)
+                       Next
+                       log.AddRange(Enumerable.Repeat(CByte(170), 256))
                    Next
-                   log.AddRange(Enumerable.Repeat(CByte(170), 256))
                    log.AddRange(Enumerable.Repeat(CByte(85), 256))
                    Dim unit As String = DefaultUnit()
                    File.WriteAllBytes(Path.Combine(unit, "datalog.bin"), log.ToArray())
                    Start(unit, "Yes", "Ok")
                    Menu("Help", "Data Acquisition").PerformClick()
-                   Dim csv As String = Path.Combine(NewFolder(), "run.csv")
+                   Dim runs As New List(Of String())
 
-                   Assert.Equal({"Save As", "File Transfer Success!"}, Answering(Sub() Forms.frmDataAcq.Button1.PerformClick(), csv, "Ok"))
+                   For Each button As Button In {Forms.frmDataAcq.Button1, Forms.frmDataAcq.Button2}
+                       Dim csv As String = Path.Combine(NewFolder(), "run.csv")
+                       Assert.Equal({"Save As", "File Transfer Success!"}, Answering(Sub() button.PerformClick(), csv, "Ok"))
+                       runs.Add(File.ReadAllLines(csv))
+                   Next
 
-                   Dim lines() As String = File.ReadAllLines(csv)
-                   Assert.Equal(17, lines.Length)
-                   Assert.StartsWith("Time,Rpm,Speed,", lines(0))
-                   Assert.Equal(18, lines(1).Split(","c).Length)
+                   Assert.Equal({17, 9}, runs.Select(Function(lines) lines.Length))
+                   Dim lastRun() As String = runs(0)
+                   Assert.StartsWith("Time,Rpm,Speed,", lastRun(0))
+                   Assert.Equal(18, lastRun(1).Split(","c).Length)
                    Assert.Equal(Enumerable.Range(0, 16).Select(Function(i) (i / 1000).ToString("0.000") & "," & 100 * i),
-                                lines.Skip(1).Select(Function(line) String.Join(",", line.Split(","c).Take(2))))
+                                lastRun.Skip(1).Select(Function(line) String.Join(",", line.Split(","c).Take(2))))
                End Sub)
     End Sub
 
