@@ -73,7 +73,7 @@ Public Class ControllerTests
     End Sub
 
     <Fact>
-    Public Sub ClickingTheOverCurrentLabelResetsTheCounters()
+    Public Sub ClickingTheOverCurrentLabelResetsTheCountersUntilTheNextOverCurrent()
         Ui.Run(Sub()
                    Dim unit As String = DefaultUnit()
                    Readings(unit, 18, 3)
@@ -85,6 +85,8 @@ Public Class ControllerTests
 
                    Assert.True(WaitFor(Function() Not Status()(1).Visible))
                    Assert.Equal(0, realTimeData.solenoidOverCurrentCounter(1))
+                   Readings(unit, 14, 1)
+                   Assert.True(WaitFor(Function() Status()(1).Visible))
                End Sub)
     End Sub
 

@@ -28,7 +28,6 @@ Namespace FTD2XX_NET
         Private awaitedLength As Integer
         Private awaitedHandler As Action(Of Byte())
         Private bootMode As Boolean
-        Private overCurrentCleared As Boolean
         Private diagnosticStates(1) As Byte
 
         ''' <summary>
@@ -142,7 +141,7 @@ Namespace FTD2XX_NET
                 Case &HA
                     Answer(Readings())
                 Case 30
-                    overCurrentCleared = True
+                    ClearOverCurrent()
                     Answer(COMMAND_OK)
                 Case 31
                     Answer(COMMAND_OK)
@@ -169,9 +168,8 @@ Namespace FTD2XX_NET
         End Function
 
         ''' <summary>
-        ''' The readings frame (sync and zeros when the unit has no readings file), with the
-        ''' over-current counters cleared after a reset and the output bit set for each solenoid
-        ''' that diagnostic mode holds on.
+        ''' The readings frame (sync and zeros when the unit has no readings file), with the output
+        ''' bit set for each solenoid that diagnostic mode holds on.
         ''' </summary>
         Private Function Readings() As Byte()
             Dim frame(63) As Byte
@@ -184,15 +182,23 @@ Namespace FTD2XX_NET
                 frame(62) = Asc("E")
                 frame(63) = Asc("P")
             End If
-            If overCurrentCleared Then
-                frame(14) = 0
-                frame(18) = 0
-            End If
             For i As Integer = 0 To 1
                 If diagnosticStates(i) <> 0 Then frame(15 + 4 * i) = frame(15 + 4 * i) Or CByte(1)
             Next
             Return frame
         End Function
+
+        ''' <summary>
+        ''' Zeroes the two over-current counters (bytes 14 and 18) in the readings file, the unit's
+        ''' live state, so that counts written after the reset show again.
+        ''' </summary>
+        Private Sub ClearOverCurrent()
+            Dim saved() As Byte = ReadUnitFile("readings.bin")
+            If saved.Length < 19 Then Return
+            saved(14) = 0
+            saved(18) = 0
+            File.WriteAllBytes(Path.Combine(folder, "readings.bin"), saved)
+        End Sub
 
         ''' <summary>
         ''' Command 0 leaves diagnostic mode; any other sets the two solenoid states.
