@@ -15,6 +15,9 @@ Public Class MyComboBox
 #Region "Events"
     Private Sub MyComboBox_DropDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DropDown
         _dropDownFlag = True
+        ' A wheel turn that changed nothing, such as at the last item, leaves the flag set; a pick
+        ' from the open list must not be put back.
+        _onMouseWheel = False
     End Sub
     Private Sub MyComboBox_DropDownClosed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DropDownClosed
         _dropDownFlag = False

@@ -54,6 +54,7 @@ Public Class MyFrameBox
 
         ' Draw the rectangle.
         e.Graphics.DrawRectangle(myPen, rect)
+        myPen.Dispose()
 
         'Set the back color the same as text.  Calling drawrectangle 
         'above causes automatic titles to not appear.
@@ -65,8 +66,10 @@ Public Class MyFrameBox
 
         ' The caption area is filled with BackColor first so the border line behind the text is
         ' hidden. The caption starts 6 pixels from the left.
-        e.Graphics.FillRectangle(New SolidBrush(BackColor), rectText)
-        e.Graphics.DrawString(Text, Font, New SolidBrush(ForeColor), rectText)
+        Using backBrush As New SolidBrush(BackColor), textBrush As New SolidBrush(ForeColor)
+            e.Graphics.FillRectangle(backBrush, rectText)
+            e.Graphics.DrawString(Text, Font, textBrush, rectText)
+        End Using
     End Sub
 #End Region
 

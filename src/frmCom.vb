@@ -178,10 +178,10 @@ Module frmCom
 
 
     ''' <summary>
-    ''' Writes outDataLength bytes, then waits up to about 2 s for inDataLength bytes. inData must
-    ''' hold at least inDataLength bytes.
+    ''' Writes outDataLength bytes, then waits up to timeOut seconds, about 2 s unless given, for
+    ''' inDataLength bytes. inData must hold at least inDataLength bytes.
     ''' </summary>
-    Public Function sendReceiveEcuData(ByVal outData() As Byte, ByVal outDataLength As UInteger, ByRef inData() As Byte, ByVal inDataLength As UInteger) As Boolean
+    Public Function sendReceiveEcuData(ByVal outData() As Byte, ByVal outDataLength As UInteger, ByRef inData() As Byte, ByVal inDataLength As UInteger, Optional ByVal timeOut As Double = 2.0) As Boolean
         Dim numBytesWritten As UInteger
         Dim numBytesRead As UInteger
         Dim ftStatus As FTD2XX_NET.FTDI.FT_STATUS
@@ -207,8 +207,8 @@ Module frmCom
             t = DateAndTime.Timer
             ' Timer counts seconds since midnight and wraps to zero. A reading under 2 is
             ' therefore treated as a timeout, because a wait started just before midnight would
-            ' otherwise never pass tStart + 2.
-            If t > tStart + 2.0 Or t < 2 Then
+            ' otherwise never pass tStart + timeOut.
+            If t > tStart + timeOut Or t < 2 Then
                 tOut = True
             End If
         Loop
@@ -928,7 +928,8 @@ Module frmCom
         ' Raw speed is in tenths, so 655 becomes 65.5.
         realTimeData.speed.cal = realTimeData.speed.raw / 10
         realTimeData.lambda.cal = ecuUnitsToLambda(CShort(realTimeData.lambda.raw), False)
-        realTimeData.systemTemperature.cal = realTimeData.systemTemperature.raw / 64
+        ' The raw value was divided by 64 when the frame was read.
+        realTimeData.systemTemperature.cal = realTimeData.systemTemperature.raw
         ' Raw voltage is in hundredths, so 1234 becomes 12.34.
         realTimeData.batteryVoltage.cal = realTimeData.batteryVoltage.raw / 100
     End Sub
@@ -1015,11 +1016,11 @@ Module frmCom
         If ecuOnline = True Then
 
             frmMain.Cursor = Cursors.WaitCursor
-            ' The read timeout is raised to 10 s while the unit writes its memory. It is restored
-            ' to 1 s right after, whatever the outcome.
+            ' The read timeout and the wait for the reply are raised to 10 s while the unit writes
+            ' its memory. The read timeout is restored to 1 s right after, whatever the outcome.
             ftStatus = ftDevice.SetTimeouts(10000, 1000)
             outputData(0) = commands.INPUT_COMMAND_SAVE_DATA
-            sendReceiveEcuData(outputData, 1, inputData, 6)
+            sendReceiveEcuData(outputData, 1, inputData, 6, 10.0)
 
             ftStatus = ftDevice.SetTimeouts(1000, 1000)
             If ecuOnline Then
@@ -1119,6 +1120,8 @@ Module frmCom
                 outputData(0) = HighByteUI(page)
                 outputData(1) = LowByteUI(page)
                 readDataAcqPage = sendReceiveEcuData(outputData, 2, inputData, 260)
+            Else
+                readDataAcqPage = False
             End If        'ready
 
             If readDataAcqPage Then

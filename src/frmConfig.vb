@@ -1171,6 +1171,7 @@ Public Class frmConfig
             lambdaText(i).Visible = lambdaVisibleFlag
         Next
         tempUnitLabel.Visible = egtVisibleFlag
+        tempUnitCombo.Visible = egtVisibleFlag
         For i = 0 To UBound(tempLabel)
             tempLabel(i).Visible = egtVisibleFlag
         Next
@@ -1207,7 +1208,8 @@ Public Class frmConfig
     End Sub
 
     ''' <summary>
-    ''' Radio 0 sets useEgtSensorFlag 0 and radio 1 sets 1. Only engineData changes here.
+    ''' Radio 0 sets useEgtSensorFlag 0 and radio 1 sets 1, and the config is written to the
+    ''' controller like any other setting.
     ''' </summary>
     Private Sub myRadioButtonClick(ByVal sender As Object, ByVal e As System.EventArgs)
         If myRadioButton(0).Checked = True Then
@@ -1216,6 +1218,7 @@ Public Class frmConfig
         If myRadioButton(1).Checked = True Then
             engineData.useEgtSensorFlag = 1
         End If
+        com.writeConfig()
         setupEnables()
     End Sub
 

@@ -237,6 +237,7 @@ Public Class frmData
             Case 10 To 12
                 numCols = 8
             Case Else
+                numCols = 10
         End Select
 
         ' With no columns the grid is hidden by moveForm and only this message shows.

@@ -257,9 +257,10 @@ Public Class frmDataAcq
 
                 dataAcqDataPointer = 0
                 ReDim dataAcqData(255, dataAcqDataPointer)
-                ' The loop stops as soon as either flag is set. If page 0 is reached before a page
-                ' filled with 85 is found, foundSecondPageFlag stays set and no file is written.
-                Do While ((Not foundFirstPageFlag) And (Not foundSecondPageFlag))
+                ' The loop stops as soon as either flag is set, or once a failed read has taken the
+                ' controller offline. If page 0 is reached before a page filled with 85 is found,
+                ' foundSecondPageFlag stays set and no file is written.
+                Do While ((Not foundFirstPageFlag) And (Not foundSecondPageFlag) And ecuOnline)
                     getPreviousPage()
                     readPage(dataAcqCurrentPage)
                     For i = 0 To 255
@@ -284,8 +285,9 @@ Public Class frmDataAcq
             End If 'control over written pages found
         End If
 
-        If (Not foundSecondPageFlag) Then
-            'either found first or second page and doesn't want the file
+        ' Only a run whose start page was found is written; a failed directory read or marker
+        ' check finds none.
+        If (foundFirstPageFlag And Not foundSecondPageFlag) Then
             If (ecuOnline) Then
                 readFile()
             End If
@@ -334,6 +336,7 @@ Public Class frmDataAcq
                     _myAnswer = frmMain.myMsgBox("File " & fileName & " already exists!" & vbCrLf & "Do you want to replace it?", myMsgBoxType.YesNo)
                     If (_myAnswer <> myMsgBoxAnswer.Yes) Then
                         myFlag = False ' dont write the file
+                        abortFlag = True
                     End If
                 End If
 

@@ -243,16 +243,17 @@ Public Class frmDiagnostics
 
     ''' <summary>
     ''' Acts only after a firing has set keyDownFlag, so a key released without a firing sends
-    ''' nothing.
+    ''' nothing. While the other solenoid fires, the release is not this firing's, so it is
+    ''' ignored.
     ''' </summary>
     Private Sub myKeyUp(ByVal key As System.Windows.Forms.Keys)
         If key = Keys.D2 Or key = Keys.NumPad2 Then
-            If keyDownFlag = True Then
+            If keyDownFlag = True And Not solenoidState1 Then
                 solenoid2Off()
             End If
         End If
         If key = Keys.D1 Or key = Keys.NumPad1 Then
-            If keyDownFlag = True Then
+            If keyDownFlag = True And Not solenoidState2 Then
                 solenoid1Off()
             End If
         End If

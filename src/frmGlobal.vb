@@ -562,9 +562,10 @@ Module frmGlobal
 
         engineData.useEgtSensorFlag = False         'set the default to the 5v type sensor
 
+        ' The defaults are in Fahrenheit, so the units are set before they are converted.
+        engineData.egtUnits = 0
         engineData.egtCal_5V = temperatureToEcuUnits(2218)
         engineData.egtCal_0V = temperatureToEcuUnits(32)
-        engineData.egtUnits = 0
         engineData.egtRangeHigh = temperatureToEcuUnits(2100)
         engineData.egtRangeLow = temperatureToEcuUnits(100)
         engineData.egtTimeOut = timeToEcuUnits(0.2)
@@ -952,7 +953,7 @@ Module frmGlobal
 
     ''' <summary>
     ''' The value is always stored in tenths of a degree Fahrenheit, whatever the display units.
-    ''' Celsius input uses a 32.2 offset, so 100 C gives 212.2 F and is stored as 2122. The clamp of
+    ''' Celsius input uses a 32 offset, so 100 C gives 212 F and is stored as 2120. The clamp of
     ''' plus or minus 3200 F keeps the result within plus or minus 32000.
     ''' </summary>
     Public Function temperatureToEcuUnits(ByVal temp As Single) As Short        'converts a temperature to ecu units from screen units
@@ -962,7 +963,7 @@ Module frmGlobal
         ' This reads the current engineData.egtUnits, so the same number converts differently once
         ' the units change.
         If engineData.egtUnits = TEMPERATURE_TYPE_C Then
-            tempF = temp * 9 / 5 + 32.2
+            tempF = temp * 9 / 5 + 32
         Else
             tempF = temp
         End If
@@ -977,14 +978,14 @@ Module frmGlobal
     End Function
 
     ''' <summary>
-    ''' This reverses temperatureToEcuUnits with the same 32.2 offset, so a Celsius value comes back
+    ''' This reverses temperatureToEcuUnits with the same 32 offset, so a Celsius value comes back
     ''' as it went in, apart from rounding to tenths.
     ''' </summary>
     Public Function ecuUnitsToTemperature(ByVal tempF As Short) As Single       'convert the integer to a float
         Dim temp As Single = tempF / 10                     'shift over
 
         If engineData.egtUnits = TEMPERATURE_TYPE_C Then
-            temp = ((temp - 32.2) * 5 / 9)
+            temp = ((temp - 32) * 5 / 9)
         End If
 
         Return temp

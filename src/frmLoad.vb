@@ -171,12 +171,22 @@ Public Class frmLoad
 
         If retVal = myMsgBoxAnswer.Yes Then
 
-            ' Cleared once the user accepts that the tuning data will be erased.
-            frmGlobal.dataChangedFlag = False
+            ' No second update can start while this one pumps messages.
+            loadButton.Enabled = False
 
-            ' A blank or whitespace-only name stops here, before the controller is contacted.
+            Dim goodFile As Boolean
+            Try
+                goodFile = checkBinaryFile(My.Computer.FileSystem.ReadAllBytes(frmGlobal.firmwareUpdateFileName))
+            Catch ex As Exception
+                goodFile = False
+            End Try
+
+            ' A blank or whitespace-only name stops here, before the controller is contacted, and
+            ' so does a file that can't be read or lacks the signature, before anything is erased.
             If Trim(frmGlobal.firmwareUpdateFileName) = "" Then
                 frmMain.myMsgBox("Please select a file?", myMsgBoxType.Ok)
+            ElseIf Not goodFile Then
+                updateInfoText("Binary File Error", True)
             Else
 
                 frmMain.Cursor = Cursors.WaitCursor
@@ -195,6 +205,9 @@ Public Class frmLoad
                 End If
 
                 If frmGlobal.ecuFoundFlag = True Then
+
+                    ' Cleared once the controller's tuning data is about to be erased.
+                    frmGlobal.dataChangedFlag = False
 
                     'if uc is not in boot mode then erase the boot sector
                     If frmGlobal.ecuInBootModeFlag = False Then
@@ -217,6 +230,7 @@ Public Class frmLoad
 
         ' Reached on every path through the handler, so the wait cursor never stays set.
         frmMain.Cursor = Cursors.Default
+        loadButton.Enabled = True
 
 
     End Sub
@@ -342,13 +356,13 @@ Public Class frmLoad
                 ' The packet buffer holds 101 bytes, so the length may be at most 44 words. For
                 ' example, 45*2+6+5=101, which fails. This test runs before the end-record test,
                 ' so the end record must also fit these limits.
-                If bytesToRead + 5 > UBound(packetData) Or index + bytesToRead + 5 > UBound(myArray) Then
+                If bytesToRead + 5 > UBound(packetData) Or index + bytesToRead - 1 > UBound(myArray) Then
                     updateInfoText(vbCrLf & "Binary File Error")
                     errorCounter = 0
                     Exit Do
                 End If
 
-                For i As Integer = 0 To bytesToRead - 1
+                For i As Integer = 0 To (fileLenData * 2) - 1
                     packetData(6 + i) = myArray((i + index + 6))
                 Next
 
@@ -404,7 +418,7 @@ Public Class frmLoad
                     'since it isn't done for the erase flash or crc check...
 
                     For i As Integer = 0 To bytesToRead - 1
-                        packetData(0) = 0
+                        packetData(i) = 0
                     Next
                     frmCom.sendEcuData(packetData, bytesToRead)
 

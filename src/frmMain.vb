@@ -70,10 +70,10 @@ Public Class frmMain
 
         Dim tempString As String
 
-        ' The managed wrapper is looked for by relative path, that is, in the current working
-        ' directory. If it is missing, End terminates the process. A missing native FTD2XX.DLL in
-        ' the system folder only blocks communication.
-        If My.Computer.FileSystem.FileExists("FTD2XX_NET.dll") Then
+        ' The managed wrapper is looked for in the program's own folder, where it is loaded from,
+        ' whatever the working directory. If it is missing, End terminates the process. A missing
+        ' native FTD2XX.DLL in the system folder only blocks communication.
+        If My.Computer.FileSystem.FileExists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FTD2XX_NET.dll")) Then
             tempString = Environment.GetFolderPath(Environment.SpecialFolder.System)
             If My.Computer.FileSystem.FileExists(tempString + "\FTD2XX.DLL") = True Then
                 usbDriverLoadedFlag = True
@@ -140,7 +140,7 @@ Public Class frmMain
         With menuExit
             .Text = "&Exit"
             .ShowShortcutKeys = True
-            .ShortcutKeys = Keys.Control Or Keys.X
+            .ShortcutKeys = Keys.Alt Or Keys.F4
         End With
 
         menuFile.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {menuOpen, menuSave, menuExit})
@@ -717,8 +717,13 @@ Public Class frmMain
             fileName = openFileDialog1.FileName
             startUpDirectory = Path.GetDirectoryName(fileName)
 
-            success = ReadDataFromFile(fileName)
-            checkForBadData()
+            Try
+                success = ReadDataFromFile(fileName)
+            Catch
+                success = False
+            End Try
+            ' The file's stages reach the controller only if the user sends them below.
+            checkForBadData(False)
 
             setupAllWindows()
 
@@ -1218,7 +1223,8 @@ Public Class frmMain
              findTheEcu(True)
         End If
 
-        If (ecuOnline = True) Then
+        ' A No to the question searches nothing, so nothing is read either.
+        If (ecuOnline = True) And (myReturn <> myMsgBoxAnswer.No) Then
 
             ' In boot-load mode no settings are read.
             If (ecuInBootModeFlag = True) Then
@@ -1535,9 +1541,9 @@ Public Class frmMain
 
     ''' <summary>
     ''' A ramp type beyond rampTypeArray is reset to 0, and that stage is written to the controller
-    ''' at once. This also happens when the data came from a file.
+    ''' at once, unless writeFlag is False, as for data from a file.
     ''' </summary>
-    Private Sub checkForBadData()
+    Private Sub checkForBadData(Optional ByVal writeFlag As Boolean = True)
         Dim updateFlag As Boolean
         Dim x As Integer
 
@@ -1552,7 +1558,7 @@ Public Class frmMain
                 Debug.Print("checkForBadData: RampType " & CStr(x))
             End If
 
-            If (updateFlag = True) Then frmCom.writeStage(x)
+            If (updateFlag = True And writeFlag) Then frmCom.writeStage(x)
 
         Next
 

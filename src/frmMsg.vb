@@ -112,12 +112,12 @@ Public Class frmMsg
         'Buttons based on type and number of buttons
         Select Case buttonCount
             Case 1
-                myButton(0).Location = New Point(Me.Width / 2 - myButton(0).Width / 2, myLabel.Bottom + 10)
+                myButton(0).Location = New Point(Me.ClientSize.Width / 2 - myButton(0).Width / 2, myLabel.Bottom + 10)
             Case 2
 
                 ' The first button ends 5 left of center and the second starts 10 to its right, so
                 ' the gap straddles the center.
-                myButton(0).Location = New Point(Me.Width / 2 - myButton(0).Width - 5, myLabel.Bottom + 10)
+                myButton(0).Location = New Point(Me.ClientSize.Width / 2 - myButton(0).Width - 5, myLabel.Bottom + 10)
                 myButton(1).Location = New Point(myButton(0).Right + 10, myButton(0).Top)
         End Select
 

@@ -1030,6 +1030,7 @@ Public Class frmStage
                 gp.AddLine(graphData.xData(N), Me.graphData.yData(N), Me.graphData.xData(N), Me.graphData.yGrid(0))
                 gp.AddLine(graphData.xData(N), Me.graphData.yGrid(0), Me.graphData.xData(0), Me.graphData.yGrid(0))
                 e.FillPath(plotFillBrush2, gp)
+                gp.Dispose()
 
                 ' draw the lines connecting the vertices
                 For i = 0 To N - 1
@@ -1060,7 +1061,7 @@ Public Class frmStage
                     e.FillEllipse(Brushes.Red, Me.graphData.xData(movePointIndex) - myLineThickness, Me.graphData.yData(movePointIndex) - myLineThickness, 2 * myLineThickness, 2 * myLineThickness)
                     updateInfoLabel(True)
                 Else
-                    updateInfoLabel(False)
+                    updateInfoLabel(hoverFlag)
 
                 End If
 
@@ -1102,6 +1103,7 @@ Public Class frmStage
                     e.FillPolygon(myBrush, myPointArray)
                     e.DrawLine(plotCursorPen, Me.graphData.xCursor(0), Me.graphData.yCursor(0), Me.graphData.xCursor(1), Me.graphData.yCursor(1))
                 End If
+                myBrush.Dispose()
             End If
 
             Me.ResumeLayout()

@@ -16,6 +16,8 @@ Public Class ControllerTests
                    Assert.Equal(-12, engineData.siExtraS(4))
 
                    engineData.rpmMax = 1
+                   Assert.Equal({"Search for the controller?"}, Answering(Sub() Menu("Controller", "Find Controller").PerformClick(), "No"))
+                   Assert.Equal(1, engineData.rpmMax)
                    Assert.Equal({"Controller Found!"}, Answering(Sub() Tool("Find The Controller").PerformClick(), "Ok"))
                    Assert.Equal(7777, engineData.rpmMax)
                End Sub)

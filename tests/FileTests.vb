@@ -38,6 +38,16 @@ Public Class FileTests
                    Assert.Equal(comStatus.ok, readConfig())
                    Assert.Equal(5555, engineData.rpmMax)
 
+                   ' A file whose stage has an unknown ramp type reaches the controller only when sent.
+                   engineData.stage(0).rampType = 9
+                   engineData.stage(0).percentArray(3) = 333
+                   Dim badRamp As String = Path.Combine(NewFolder(), "ramp.nxd")
+                   Answering(Sub() Menu("File", "Save").PerformClick(), badRamp, "Ok")
+                   Start(unit, "Yes", "Ok")
+                   Answering(Sub() Menu("File", "Open").PerformClick(), badRamp, "No")
+                   Start(unit, "Yes", "Ok")
+                   Assert.NotEqual(333, engineData.stage(0).percentArray(3))
+
                    Dim saved() As Byte = File.ReadAllBytes(tune)
                    saved(saved.Length - 1) = 0
                    File.WriteAllBytes(tune, saved)

@@ -32,9 +32,12 @@ Public Class RuleTests
     <Fact>
     Public Sub TemperatureIsKeptInTenthsOfFahrenheit()
         engineData.egtUnits = TEMPERATURE_TYPE_C
-        Assert.Equal(2122, temperatureToEcuUnits(100))
-        Assert.Equal(100.0, ecuUnitsToTemperature(2122), 3)
-        engineData.egtUnits = 0
+        Assert.Equal(2120, temperatureToEcuUnits(100))
+        Assert.Equal(100.0, ecuUnitsToTemperature(2120), 3)
+        ' The EGT defaults are Fahrenheit whatever the units before.
+        initTemp()
+        Assert.Equal({22180S, 320S}, {engineData.egtCal_5V, engineData.egtCal_0V})
+        Assert.Equal(0, engineData.egtUnits)
         Assert.Equal(5000, temperatureToEcuUnits(500))
         Assert.Equal(32000, temperatureToEcuUnits(4000))
         Assert.Equal(-32000, temperatureToEcuUnits(-4000))
@@ -95,6 +98,12 @@ Public Class RuleTests
 
                    Assert.Equal(6, grid.ColumnCount)
                    Assert.True(grid.Visible)
+
+                   ' All three stages, as a file or a controller may hold them, and four sensors.
+                   engineData.stage(1).enable = 1
+                   engineData.stage(2).enable = 1
+                   Forms.frmData.setupForm()
+                   Assert.Equal(10, grid.ColumnCount)
                End Sub)
     End Sub
 

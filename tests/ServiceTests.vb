@@ -23,22 +23,31 @@ Public Class ServiceTests
                                                          WaitFor(Function() Not realTimeData.solenoidDigitalOut.Contains(1))
                                                          outputs.Add(String.Join(" ", realTimeData.solenoidDigitalOut.Take(2)))
                                                      Next
+                                                     ' Key 2 pressed and released while key 1 is held leaves solenoid 1 to key 1.
+                                                     Raise(diagnostics.Button1, "OnKeyDown", New KeyEventArgs(Keys.D1))
+                                                     Raise(diagnostics.Button1, "OnKeyDown", New KeyEventArgs(Keys.D2))
+                                                     Raise(diagnostics.Button1, "OnKeyUp", New KeyEventArgs(Keys.D2))
+                                                     WaitFor(Function() realTimeData.solenoidDigitalOut.Contains(1))
+                                                     outputs.Add(String.Join(" ", realTimeData.solenoidDigitalOut.Take(2)))
+                                                     Raise(diagnostics.Button1, "OnKeyUp", New KeyEventArgs(Keys.D1))
+                                                     WaitFor(Function() Not realTimeData.solenoidDigitalOut.Contains(1))
+                                                     outputs.Add(String.Join(" ", realTimeData.solenoidDigitalOut.Take(2)))
                                                      Press(diagnostics, "Exit")
                                                  End Sub))
 
-                   Assert.Equal({"1000 rpm: False False", "1 0", "0 0", "0 1", "0 0"}, outputs)
+                   Assert.Equal({"1000 rpm: False False", "1 0", "0 0", "0 1", "0 0", "1 0", "0 0"}, outputs)
                End Sub)
     End Sub
 
     ''' <summary>
-    ''' A firmware file: the "PE " signature, records from offset 100, an end record and padding.
+    ''' A firmware file: the "PE " signature, records from offset 100, and an end record last.
     ''' </summary>
     Private Shared Function FirmwareFile(ByVal signature As String) As String
         Dim firmware As New List(Of Byte)(Text.Encoding.ASCII.GetBytes(signature))
         firmware.AddRange(New Byte(99 - firmware.Count) {})
         firmware.AddRange({&H0, &H2, 2, 0, 0, 0, &H11, &H22, &H33, &H44})
         firmware.AddRange({&H10, &H2, 1, 0, 0, 0, &H55, &H66})
-        firmware.AddRange(New Byte(21) {})
+        firmware.AddRange(New Byte(5) {})
         Dim fileName As String = Path.Combine(NewFolder(), "update.nxb")
         File.WriteAllBytes(fileName, firmware.ToArray())
         Return fileName
@@ -85,6 +94,8 @@ Public Class ServiceTests
                    Assert.Contains("Binary File Error", Update(FirmwareFile("XE ")))
 
                    Assert.False(File.Exists(Path.Combine(unit, "flash.bin")))
+                   Answering(Sub() findTheEcu(False))
+                   Assert.False(ecuInBootModeFlag)
                End Sub)
     End Sub
 
@@ -124,6 +135,10 @@ Public Class ServiceTests
                    Next
 
                    Assert.Equal({17, 9}, runs.Select(Function(lines) lines.Length))
+                   ' A directory pointing at a page that isn't erased finds no run, and no file is offered.
+                   log(1) = 8
+                   File.WriteAllBytes(Path.Combine(unit, "datalog.bin"), log.ToArray())
+                   Assert.Empty(Answering(Sub() Forms.frmDataAcq.Button1.PerformClick()))
                    Dim lastRun() As String = runs(0)
                    Assert.StartsWith("Time,Rpm,Speed,", lastRun(0))
                    Assert.Equal(18, lastRun(1).Split(","c).Length)

@@ -3,7 +3,11 @@ Public Class StartTests
     <Fact>
     Public Sub StartOpensTheMainWindowOfflineWithoutAController()
         Ui.Run(Sub()
+                   ' Started from another folder than its own, the program still finds its driver.
+                   Dim folder As String = Directory.GetCurrentDirectory()
+                   Directory.SetCurrentDirectory(NewFolder())
                    Dim shown = Start(Path.Combine(NewFolder(), "unplugged"), "Yes", "Ok")
+                   Directory.SetCurrentDirectory(folder)
 
                    Assert.Equal({"Search for the controller?", "Controller Not Found!"}, shown)
                    Assert.Equal({"File", "Controller", "Tuning/Configuration", "Display", "Help"},

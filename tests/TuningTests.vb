@@ -22,6 +22,15 @@ Public Class TuningTests
                    Assert.Equal(1, engineData.rpmEnable)
                    Assert.Equal(6500, engineData.rpmMax)
                    Assert.Equal(DISPLAY_KPH, engineData.speedUnits)
+
+                   ' A wheel turn on the closed list at its last item changes nothing; a pick from the
+                   ' list opened later stands.
+                   Raise(config.speedUnitsCombo, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 0, 0, -120))
+                   Raise(config.speedUnitsCombo, "OnDropDown", EventArgs.Empty)
+                   config.speedUnitsCombo.SelectedIndex = DISPLAY_MPH
+                   Raise(config.speedUnitsCombo, "OnDropDownClosed", EventArgs.Empty)
+                   Assert.Equal(comStatus.ok, readConfig())
+                   Assert.Equal(DISPLAY_MPH, engineData.speedUnits)
                End Sub)
     End Sub
 

@@ -226,10 +226,10 @@ Module Ui
     End Sub
 
     ''' <summary>
-    ''' Raises an input event of a control, such as OnMouseDown, as Windows Forms does.
+    ''' Raises an event of a control, such as OnMouseDown, as Windows Forms does.
     ''' </summary>
     Public Sub Raise(ByVal target As Control, ByVal handler As String, ByVal e As EventArgs)
-        GetType(Control).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {e})
+        target.GetType().GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, {e})
     End Sub
 
     ''' <summary>
