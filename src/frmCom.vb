@@ -23,7 +23,7 @@ Module frmCom
     ''' </summary>
     Public Sub checkForEcu()
 
-        outputData(0) = 104
+        outputData(0) = commands.INPUT_COMMAND_HELLO
         sendReceiveEcuData(outputData, 1, inputData, 16)
 
     End Sub
@@ -48,7 +48,7 @@ Module frmCom
                 ' ecuOnline is set before the hello so that sendReceiveEcuData can clear it on
                 ' timeout.
                 ecuOnline = True
-                outputData(0) = 104
+                outputData(0) = commands.INPUT_COMMAND_HELLO
                 sendReceiveEcuData(outputData, 1, inputData, 16)
             Else
                 If usbDriverLoadedFlag Then
@@ -363,7 +363,7 @@ Module frmCom
     ''' </summary>
     Public Sub eraseBootSector()
         If ecuInBootModeFlag = False Then
-            outputData(0) = Asc("B")
+            outputData(0) = commands.INPUT_COMMAND_ERASE_BOOT_SECTOR
             sendEcuData(outputData, 1)
             frmMain.Delay(20)
             findTheEcu()
@@ -372,7 +372,7 @@ Module frmCom
     End Sub
 
     Public Sub reBoot()
-        outputData(0) = Asc("R")
+        outputData(0) = commands.INPUT_COMMAND_REBOOT
         sendEcuData(outputData, 1)
     End Sub
 
@@ -383,7 +383,7 @@ Module frmCom
     Public Function eraseFlash() As Boolean
         eraseFlash = False
 
-        outputData(0) = Asc("e")
+        outputData(0) = commands.INPUT_COMMAND_ERASE_FLASH
 
         eraseFlash = sendEcuData(outputData, 1)
 
@@ -402,7 +402,7 @@ Module frmCom
 
         writeFlashSetup = False
 
-        outputData(0) = Asc("w")
+        outputData(0) = commands.INPUT_COMMAND_WRITE_FLASH_SETUP
 
         writeFlashSetup = sendEcuData(outputData, 1)
 
@@ -887,23 +887,23 @@ Module frmCom
 
             ' Status bits are 1 for digital output, 2 for armed, 4 for gear and 8 for error. For
             ' example, 11 sets output, armed and error, with gear clear.
-            If realTimeData.solenoidStatus(i) And &H2 Then
+            If realTimeData.solenoidStatus(i) And ARM_BIT Then
                 realTimeData.solenoidArm(i).cal = 1
             Else
                 realTimeData.solenoidArm(i).cal = 0
             End If
-            If realTimeData.solenoidStatus(i) And &H4 Then
+            If realTimeData.solenoidStatus(i) And FIRST_GEAR_BIT Then
                 realTimeData.solenoidGear(i).cal = 1
             Else
                 realTimeData.solenoidGear(i).cal = 0
             End If
-            If realTimeData.solenoidStatus(i) And &H8 Then
+            If realTimeData.solenoidStatus(i) And OVER_CURRENT_BIT Then
                 realTimeData.solenoidPercent(i).errorFlag = True
             Else
                 realTimeData.solenoidPercent(i).errorFlag = False
             End If
 
-            If realTimeData.solenoidStatus(i) And &H1 Then
+            If realTimeData.solenoidStatus(i) And DIGITAL_OUTPUT_BIT Then
                 x = 1
             Else
                 x = 0

@@ -603,16 +603,16 @@ Public Class frmMain
         tempString = ""
         ' Codes 6 and 7, and anything above 11, leave the text empty and hide the label.
         Select Case realTimeData.dataAcqEvent
-            Case 0 : tempString = ""
-            Case 1 : tempString = "Write Directory 1 "
-            Case 2 : tempString = "Write Directory 2 "
-            Case 3 : tempString = "Running "
-            Case 4 : tempString = "Wait for Format "
-            Case 5 : tempString = "Format "
-            Case 8 : tempString = "Wait for Start "
-            Case 9 : tempString = "Stop 1 "
-            Case 10 : tempString = "Stop 2 "
-            Case 11 : tempString = "none "
+            Case DATA_ACQ_EVENT_NOT_AVALIBLE : tempString = ""
+            Case DATA_ACQ_EVENT_READ_DIRECTORY : tempString = "Write Directory 1 "
+            Case DATA_ACQ_EVENT_WRITE_DIRECTORY : tempString = "Write Directory 2 "
+            Case DATA_ACQ_EVENT_RUNNING : tempString = "Running "
+            Case DATA_ACQ_EVENT_WAIT_FOR_FORMAT : tempString = "Wait for Format "
+            Case DATA_ACQ_EVENT_FORMAT : tempString = "Format "
+            Case DATA_ACQ_EVENT_WAIT_FOR_START : tempString = "Wait for Start "
+            Case DATA_ACQ_EVENT_WRITE_STOP_1 : tempString = "Stop 1 "
+            Case DATA_ACQ_EVENT_WRITE_STOP_2 : tempString = "Stop 2 "
+            Case DATA_ACQ_EVENT_NONE : tempString = "none "
         End Select
 
         ' isOnlineFlag stays True when offline, so the label is hidden only in boot-load mode or
