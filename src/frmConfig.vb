@@ -55,7 +55,7 @@ Public Class frmConfig
         InitializeComponent()
         ' Add any initialization after the InitializeComponent() call.
         Me.Text = "Input Config"
-        windowNumber = 4
+        windowNumber = frmConfigWindowNumber
 
         Me.MaximizeBox = False
         Me.MinimizeBox = False
@@ -889,17 +889,14 @@ Public Class frmConfig
 
     End Sub
 
-    ''' <summary>
-    ''' 4 matches windowNumber.
-    ''' </summary>
     Private Sub frmStage_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
-        windowWithFocus = 4
+        windowWithFocus = frmConfigWindowNumber
 
 
     End Sub
 
     Private Sub frmStage_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
-        windowWithFocus = 0
+        windowWithFocus = frmMainWindowNumber
     End Sub
 
     ''' <summary>

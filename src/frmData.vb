@@ -55,9 +55,9 @@ Public Class frmData
         Me.SetStyle(ControlStyles.AllPaintingInWmPaint, True)
 
         Me.Text = "Data"
-        ' Index into frmGlobal.saveWindow. It matches the value 5 written to windowWithFocus on
+        ' Index into frmGlobal.saveWindow. It matches the value written to windowWithFocus on
         ' activation.
-        windowNumber = 5
+        windowNumber = frmDataWindowNumber
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.StartPosition = Windows.Forms.FormStartPosition.Manual
@@ -578,11 +578,11 @@ Public Class frmData
     End Sub
 
     Private Sub frmStage_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
-        frmGlobal.windowWithFocus = 5
+        frmGlobal.windowWithFocus = frmDataWindowNumber
     End Sub
 
     Private Sub frmStage_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
-        frmGlobal.windowWithFocus = 0
+        frmGlobal.windowWithFocus = frmMainWindowNumber
     End Sub
 
     Private Sub frmStage_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing

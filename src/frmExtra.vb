@@ -11,8 +11,8 @@ Public Class frmExtra
         ' This call is required by the designer.
         InitializeComponent()
         Me.Text = "Extra"
-        ' Slot 6 in saveWindow. It matches the windowWithFocus value set on activation.
-        windowNumber = 6
+        ' Slot in saveWindow. It matches the windowWithFocus value set on activation.
+        windowNumber = frmExtraWindowNumber
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.StartPosition = FormStartPosition.Manual
@@ -54,11 +54,11 @@ Public Class frmExtra
 
 
     Private Sub frmStage_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
-        windowWithFocus = 6
+        windowWithFocus = frmExtraWindowNumber
     End Sub
 
     Private Sub frmStage_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
-        windowWithFocus = 0
+        windowWithFocus = frmMainWindowNumber
     End Sub
 
 

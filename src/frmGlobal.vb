@@ -709,7 +709,7 @@ Module frmGlobal
         saveWindow(frmMainWindowNumber).height = 850
 
         'reset the other windows
-        For i = 1 To 7
+        For i = 1 To NUMBER_OF_WINDOWS
             saveWindow(i).top = 10 + i * 10
             saveWindow(i).left = 10 + i * 10
             saveWindow(i).width = 300
@@ -727,18 +727,18 @@ Module frmGlobal
         saveWindow(frmConfigWindowNumber).height = 580
 
         'stage 1, 2, 3 windows in one spot
-        saveWindow(1).top = 145   'y placment
-        saveWindow(1).left = 50
+        saveWindow(frmStageOneWindowNumber).top = 145   'y placment
+        saveWindow(frmStageOneWindowNumber).left = 50
 
-        saveWindow(2).top = 145   'y placment
-        saveWindow(2).left = 100
+        saveWindow(frmStageTwoWindowNumber).top = 145   'y placment
+        saveWindow(frmStageTwoWindowNumber).left = 100
 
-        saveWindow(3).top = 145   'y placment
-        saveWindow(3).left = 150
+        saveWindow(frmStageThreeWindowNumber).top = 145   'y placment
+        saveWindow(frmStageThreeWindowNumber).left = 150
 
         'extras window
-        saveWindow(6).width = 200
-        saveWindow(6).height = 200
+        saveWindow(frmExtraWindowNumber).width = 200
+        saveWindow(frmExtraWindowNumber).height = 200
     End Sub
 
     Public Sub resetConfig()                            'reset the config information

@@ -660,7 +660,7 @@ Public Class frmMain
         ' saved-open flag is cleared so setupAllWindows does not keep trying to reopen it.
         If (engineData.controllerType = 1) Then
             If (engineData.stage(1).enable > 0) Then myMsgBox("Do not configure Stage 2 when using a single 120 Amp stage!", myMsgBoxType.Critical)
-            saveWindow(2).open = False
+            saveWindow(frmStageTwoWindowNumber).open = False
         Else
             frmStageTwo.setupWindow()
             frmStageTwo.BringToFront()
@@ -1109,18 +1109,18 @@ Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' saveWindow(0) is the main form. Bounds are stored only in the Normal state, so a maximized
-    ''' or minimized window keeps its last normal size and position.
+    ''' saveWindow(frmMainWindowNumber) is the main form. Bounds are stored only in the Normal
+    ''' state, so a maximized or minimized window keeps its last normal size and position.
     ''' </summary>
     Private Sub frmMain_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
-        saveWindow(0).open = True
-        saveWindow(0).windowState = Me.WindowState
+        saveWindow(frmMainWindowNumber).open = True
+        saveWindow(frmMainWindowNumber).windowState = Me.WindowState
 
         If (Me.WindowState = FormWindowState.Normal) Then
-            saveWindow(0).top = Me.Top
-            saveWindow(0).left = Me.Left
-            saveWindow(0).width = Me.Width
-            saveWindow(0).height = Me.Height
+            saveWindow(frmMainWindowNumber).top = Me.Top
+            saveWindow(frmMainWindowNumber).left = Me.Left
+            saveWindow(frmMainWindowNumber).width = Me.Width
+            saveWindow(frmMainWindowNumber).height = Me.Height
         End If
 
         WriteConfigFile()
@@ -1155,11 +1155,11 @@ Public Class frmMain
         ReadConfigFile()
 
         'Restore window size and position
-        Me.Top = saveWindow(0).top
-        Me.Left = saveWindow(0).left
-        Me.Width = saveWindow(0).width
-        Me.Height = saveWindow(0).height
-        Me.WindowState = saveWindow(0).windowState
+        Me.Top = saveWindow(frmMainWindowNumber).top
+        Me.Left = saveWindow(frmMainWindowNumber).left
+        Me.Width = saveWindow(frmMainWindowNumber).width
+        Me.Height = saveWindow(frmMainWindowNumber).height
+        Me.WindowState = saveWindow(frmMainWindowNumber).windowState
 
         ' This overrides the directory just read from the config file, so every session starts in
         ' the application folder.
@@ -1287,18 +1287,17 @@ Public Class frmMain
    '==========================================================================================================================================================
 
     Public Sub setupAllWindows()
-        Dim x, y As Integer
+        Dim x As Integer
 
-        For x = 1 To 6
+        For x = frmStageOneWindowNumber To frmExtraWindowNumber
             If (saveWindow(x).open = True) Then
-                y = x - 1
-                Select Case y
-                    Case 0 : openStageOne()
-                    Case 1 : openStageTwo()
-                    Case 2 : openStageThree()
-                    Case 3 : openConfig()
-                    Case 4 : openData()
-                    Case 5 : openExtra()
+                Select Case x
+                    Case frmStageOneWindowNumber : openStageOne()
+                    Case frmStageTwoWindowNumber : openStageTwo()
+                    Case frmStageThreeWindowNumber : openStageThree()
+                    Case frmConfigWindowNumber : openConfig()
+                    Case frmDataWindowNumber : openData()
+                    Case frmExtraWindowNumber : openExtra()
                     Case Else : MsgBox("Window " & CStr(x) & " not defined!")
 
                 End Select

@@ -139,15 +139,15 @@ Public Class frmStage
         ' update label text
         Select Case myIndex
             Case 0
-                windowNumber = 1
+                windowNumber = frmStageOneWindowNumber
                 Me.Text = "Stage 1: Setup"
                 afrFlag = False
             Case 1
-                windowNumber = 2
+                windowNumber = frmStageTwoWindowNumber
                 Me.Text = "Stage 2: Setup"
                 afrFlag = False
             Case 2
-                windowNumber = 3
+                windowNumber = frmStageThreeWindowNumber
                 Me.Text = "Stage AFR Correction (Closed Loop): Setup"
                 afrFlag = True
             Case Else
@@ -182,17 +182,17 @@ Public Class frmStage
     Private Sub frmStage_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         Select Case myIndex
             Case 0
-                frmGlobal.windowWithFocus = 1
+                frmGlobal.windowWithFocus = frmStageOneWindowNumber
             Case 1
-                frmGlobal.windowWithFocus = 2
+                frmGlobal.windowWithFocus = frmStageTwoWindowNumber
             Case 2
-                frmGlobal.windowWithFocus = 3
+                frmGlobal.windowWithFocus = frmStageThreeWindowNumber
         End Select
 
     End Sub
 
     Private Sub frmStage_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Deactivate
-        frmGlobal.windowWithFocus = 0
+        frmGlobal.windowWithFocus = frmMainWindowNumber
 
     End Sub
 
@@ -231,11 +231,11 @@ Public Class frmStage
             Me.Left = frmGlobal.saveWindow(windowNumber).left
 
             Select Case windowNumber
-                Case 1
+                Case frmStageOneWindowNumber
                     Me.ClientSize = New Point(590, 535)
-                Case 2
+                Case frmStageTwoWindowNumber
                     Me.ClientSize = New Point(590, 535)
-                Case 3
+                Case frmStageThreeWindowNumber
                     Me.ClientSize = New System.Drawing.Point(800, 535)
             End Select
         End If
