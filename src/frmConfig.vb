@@ -697,9 +697,9 @@ Public Class frmConfig
         ' limits times the 6.8947 factor used in correctMap: 300 × 6.8947 ≈ 2068, and 4361 ×
         ' 6.8947 ≈ 30068, against the 30000 used. Limits of this size keep converted values inside
         ' Short range (±32767).
-        If engineData.mapType = 1 Then
+        If engineData.mapType = MAP_TYPE_USER_HIGH_PRESSURE Then
             newFormat = "F0"
-            If engineData.mapUnits = 1 Then
+            If engineData.mapUnits = MAP_UNITS_KPA Then
 
                 newMax = 30000
                 newMin = -30000
@@ -708,7 +708,7 @@ Public Class frmConfig
                 newMin = -4361
             End If
         Else
-            If engineData.mapUnits = 1 Then
+            If engineData.mapUnits = MAP_UNITS_KPA Then
                 newFormat = "F1"
                 newMax = 2068
                 newMin = -2068
@@ -1110,7 +1110,7 @@ Public Class frmConfig
 
         ' Types 2 to 4 disable the 0.5 V and 4.5 V calibration rows and their unit labels 5 and 6,
         ' matching correctMap, which rescales calibration only for types 0 and 1.
-        If engineData.mapType = 2 Or engineData.mapType = 3 Or engineData.mapType = 4 Then
+        If engineData.mapType = MAP_TYPE_GM_1 Or engineData.mapType = MAP_TYPE_GM_2 Or engineData.mapType = MAP_TYPE_GM_3 Then
             mapLabel(0).Enabled = False
             mapLabel(1).Enabled = False
             mapText(0).Enabled = False
@@ -1597,7 +1597,7 @@ Public Class frmConfig
             Case Else
                 myFactor = 14.7
         End Select
-        If engineData.lambdaUnits = 0 Then
+        If engineData.lambdaUnits = DISPLAY_LAMBDA Then
 
             holdValue = engineData.lambdaRangeHigh / myFactor
             engineData.lambdaRangeHigh = CShort(holdValue)
@@ -1665,14 +1665,14 @@ Public Class frmConfig
     Private Sub correctMap()
         Dim myFactor As Single
 
-        If engineData.mapUnits = 0 Then
-            If engineData.mapType = 1 Then
+        If engineData.mapUnits = MAP_UNITS_PSI Then
+            If engineData.mapType = MAP_TYPE_USER_HIGH_PRESSURE Then
                 myFactor = 0.14503825
             Else
                 myFactor = 1.4503825
             End If
         Else
-            If engineData.mapType = 1 Then
+            If engineData.mapType = MAP_TYPE_USER_HIGH_PRESSURE Then
                 myFactor = 6.8947334
             Else
                 myFactor = 0.68947333
@@ -1686,7 +1686,7 @@ Public Class frmConfig
 
         ' Calibration points are rescaled only for types 0 and 1. setupEnables greys the
         ' calibration rows for types 2 to 4.
-        If engineData.mapType = 0 Or engineData.mapType = 1 Then
+        If engineData.mapType = MAP_TYPE_USER Or engineData.mapType = MAP_TYPE_USER_HIGH_PRESSURE Then
             engineData.mapCalHigh = CShort(engineData.mapCalHigh * myFactor)
             engineData.mapCalLow = CShort(engineData.mapCalLow * myFactor)
         End If

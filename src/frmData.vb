@@ -171,7 +171,7 @@ Public Class frmData
                 frmGlobal.realTimeData.solenoidArm(stageNum).enable = True
                 frmGlobal.realTimeData.solenoidGear(stageNum).enable = True
                 ' Arm type 0 keeps the arm cell blank but still takes its slot in the grid.
-                If frmGlobal.engineData.stage(stageNum).armType = 0 Then
+                If frmGlobal.engineData.stage(stageNum).armType = ARM_TYPE_NOTHING Then
                     frmGlobal.realTimeData.solenoidArm(stageNum).skipFlag = True
                 Else
                     frmGlobal.realTimeData.solenoidArm(stageNum).skipFlag = False
@@ -380,7 +380,7 @@ Public Class frmData
 
         ' Runs on every update. For controllerType 1 it hides all stage #2 items, even after
         ' setupForm enabled them.
-        If frmGlobal.engineData.controllerType = 1 Then
+        If frmGlobal.engineData.controllerType = CONTROLLER_TYPE_SINGLE Then
             frmGlobal.realTimeData.solenoidArm(1).skipFlag = True
             frmGlobal.realTimeData.solenoidArm(1).enable = False
             frmGlobal.realTimeData.solenoidPercent(1).skipFlag = True
@@ -438,12 +438,12 @@ Public Class frmData
             If frmGlobal.engineData.stage(0).enable > 0 Then
                 myLabel(0).Text = "Stage #1 Retard "
                 ' Only rampType 1 shows the running solenoid time.
-                If frmGlobal.engineData.stage(0).rampType = 1 Then
+                If frmGlobal.engineData.stage(0).rampType = RAMP_TYPE_TIME Then
                     myLabel(0).Text = myLabel(0).Text & " (Time " & frmGlobal.realTimeData.solenoidTime(0).ToString("F2") & " sec)"
                 End If
             Else
                 myLabel(0).Text = "Stage #3 Retard "
-                If frmGlobal.engineData.stage(2).rampType = 1 Then
+                If frmGlobal.engineData.stage(2).rampType = RAMP_TYPE_TIME Then
                     myLabel(0).Text = myLabel(0).Text & " (Time " & frmGlobal.realTimeData.solenoidTime(2).ToString("F2") & " sec)"
                 End If
             End If
@@ -454,13 +454,13 @@ Public Class frmData
         If frmGlobal.engineData.stage(1).enable > 0 Then
             ' controllerType 1 hides the stage #2 label here, while OnPaint still draws its circle
             ' when the stage is enabled.
-            If frmGlobal.engineData.controllerType = 1 Then
+            If frmGlobal.engineData.controllerType = CONTROLLER_TYPE_SINGLE Then
                 myLabel(1).Visible = False
             Else
                 myLabel(1).Visible = True
             End If
             myLabel(1).Text = "Stage #2 Retard "
-            If frmGlobal.engineData.stage(1).rampType = 1 Then
+            If frmGlobal.engineData.stage(1).rampType = RAMP_TYPE_TIME Then
                 myLabel(1).Text = myLabel(1).Text & " (Time " & frmGlobal.realTimeData.solenoidTime(1).ToString("F2") & " sec)"
             End If
         Else

@@ -658,7 +658,7 @@ Public Class frmMain
 
         ' Controller type 1 has a single 120 Amp stage, so the Stage 2 window is refused. Its
         ' saved-open flag is cleared so setupAllWindows does not keep trying to reopen it.
-        If (engineData.controllerType = 1) Then
+        If (engineData.controllerType = CONTROLLER_TYPE_SINGLE) Then
             If (engineData.stage(1).enable > 0) Then myMsgBox("Do not configure Stage 2 when using a single 120 Amp stage!", myMsgBoxType.Critical)
             saveWindow(frmStageTwoWindowNumber).open = False
         Else
@@ -1523,7 +1523,7 @@ Public Class frmMain
     ''' </summary>
     Public Sub setupControllerType()
 
-        If (engineData.controllerType = 1) Then
+        If (engineData.controllerType = CONTROLLER_TYPE_SINGLE) Then
             Debug.Print("Fix " & CStr(engineData.stage(1).enable))
 
             If (engineData.stage(1).enable > 0) Then

@@ -366,7 +366,7 @@ Public Class frmStage
         If myIndex = 2 Then
 
             ' update the label with the units based on the units selected
-            If frmGlobal.engineData.lambdaUnits = 0 Then
+            If frmGlobal.engineData.lambdaUnits = DISPLAY_LAMBDA Then
                 closedLooplabel.Text = "Lambda Setpoint"
             Else
                 closedLooplabel.Text = "AFR Setpoint"
@@ -565,15 +565,15 @@ Public Class frmStage
 
         ' default values
         Select Case frmGlobal.engineData.stage(i).rampType
-            Case 3
+            Case RAMP_TYPE_MAP
 
                 ' update units string - only available to metric!
 
                 Select Case frmGlobal.engineData.mapUnits
-                    Case 1
+                    Case MAP_UNITS_KPA
                         rampUnits = "kPa"
                         rampFormat = "F1"
-                    Case 0
+                    Case MAP_UNITS_PSI
                         rampUnits = "psi"
                         rampFormat = "F2"
                     Case Else
@@ -581,8 +581,8 @@ Public Class frmStage
                 End Select
 
                 ' override if pressure is barometric
-                If frmGlobal.engineData.mapType = 1 Then
-                    ' A mapType of 1 shows whole numbers whatever the pressure units.
+                If frmGlobal.engineData.mapType = MAP_TYPE_USER_HIGH_PRESSURE Then
+                    ' A high pressure sensor shows whole numbers whatever the pressure units.
                     rampFormat = "F0"
                 End If
                 rampName = "Pressure "
@@ -591,7 +591,7 @@ Public Class frmStage
                 rampLabel(2).Text = "Start Pressure"
                 rampLabel(3).Text = "Final Pressure"
 
-            Case 0
+            Case RAMP_TYPE_RPM
                 rampUnits = "RPM"
                 rampFormat = "F0"
                 rampName = "RPM"
@@ -600,13 +600,13 @@ Public Class frmStage
                 rampLabel(2).Text = "Start RPM"
                 rampLabel(3).Text = "Final RPM"
 
-            Case 4
+            Case RAMP_TYPE_SPEED
                 ' update units string
 
                 Select Case frmGlobal.engineData.speedUnits
-                    Case 0
+                    Case DISPLAY_MPH
                         rampUnits = "MPH"
-                    Case 1
+                    Case DISPLAY_KPH
                         rampUnits = "KPH"
                     Case Else
                         s = "unknown"
@@ -619,7 +619,7 @@ Public Class frmStage
                 rampLabel(2).Text = "Start Speed"
                 rampLabel(3).Text = "Final Speed"
 
-            Case 1
+            Case RAMP_TYPE_TIME
                 rampFormat = "F2"
                 rampUnits = "(sec)"
                 rampName = "Time "
@@ -628,7 +628,7 @@ Public Class frmStage
                 rampLabel(2).Text = "Start Time"
                 rampLabel(3).Text = "Final Time"
 
-            Case 2
+            Case RAMP_TYPE_TPS
                 rampFormat = "F1"
                 rampUnits = "(%)"
                 rampName = "TPS "
@@ -637,7 +637,7 @@ Public Class frmStage
                 rampLabel(2).Text = "Start TPS"
                 rampLabel(3).Text = "Final TPS"
 
-            Case 5
+            Case RAMP_TYPE_TEMP
                 rampFormat = "F0"
                 rampUnits = frmGlobal.realTimeData.egt.unitStr
                 rampName = "EGT "
@@ -919,29 +919,29 @@ Public Class frmStage
 
         ' stage ramp display error text
         Select Case frmGlobal.engineData.stage(myIndex).rampType
-            Case 3
+            Case RAMP_TYPE_MAP
                 If frmGlobal.engineData.mapEnable = 0 Then
                     s = "Pressure must be defined for this stage to work!"
                 End If
-            Case 0
+            Case RAMP_TYPE_RPM
                 If frmGlobal.engineData.rpmEnable = 0 Then
                     s = "RPM must be defined for this stage to work!"
                 End If
-            Case 4
+            Case RAMP_TYPE_SPEED
                 If frmGlobal.engineData.speedEnable = 0 Then
                     s = "Speed must be defined for this stage to work!"
                 End If
             ' The time ramp also reports a missing TPS, like the TPS ramp.
-            Case 1
+            Case RAMP_TYPE_TIME
                 If frmGlobal.engineData.tpsEnable = 0 Then
                     s = "TPS must be defined for this stage to work!"
                 End If
-            Case 2
+            Case RAMP_TYPE_TPS
                 If frmGlobal.engineData.tpsEnable = 0 Then
                     s = "TPS must be defined for this stage to work!"
                 End If
             ' EGT needs both lambdaEnable and useEgtSensorFlag to be set.
-            Case 5
+            Case RAMP_TYPE_TEMP
                 If frmGlobal.engineData.lambdaEnable = 0 Or frmGlobal.engineData.useEgtSensorFlag = 0 Then
                     s = "EGT must be defined for this stage to work!"
                 End If
@@ -1342,7 +1342,7 @@ Public Class frmStage
 
         ' The ramp time combo applies only to the time ramp (rampType 1), the one type for which
         ' setDefaults also sets rampTimeType.
-        If frmGlobal.engineData.stage(myIndex).rampType = 1 Then
+        If frmGlobal.engineData.stage(myIndex).rampType = RAMP_TYPE_TIME Then
 
             ' show ramp time combo box
 
@@ -1477,19 +1477,19 @@ Public Class frmStage
     ''' </summary>
     Private Function rampToEcuUnits(ByVal data As Single) As Short
         Select Case frmGlobal.engineData.stage(myIndex).rampType
-            Case 3
+            Case RAMP_TYPE_MAP
                 rampToEcuUnits = pressureToEcuUnits(data, _
                                 frmGlobal.engineData.mapType, _
                                 frmGlobal.engineData.mapUnits)
-            Case 0
+            Case RAMP_TYPE_RPM
                 rampToEcuUnits = data
-            Case 4
+            Case RAMP_TYPE_SPEED
                 rampToEcuUnits = speedToEcuUnits(data)
-            Case 1
+            Case RAMP_TYPE_TIME
                 rampToEcuUnits = timeToEcuUnits(data)
-            Case 2
+            Case RAMP_TYPE_TPS
                 rampToEcuUnits = percentToEcuUnits(data)
-            Case 5
+            Case RAMP_TYPE_TEMP
                 rampToEcuUnits = temperatureToEcuUnits(data)
             Case Else
                 rampToEcuUnits = 0
@@ -1498,19 +1498,19 @@ Public Class frmStage
 
     Private Function ecuUnitsToRamp(ByVal data As Short) As Single
         Select Case frmGlobal.engineData.stage(myIndex).rampType
-            Case 3
+            Case RAMP_TYPE_MAP
                 ecuUnitsToRamp = ecuUnitsToPressure(data, _
                                 frmGlobal.engineData.mapType, _
                                 frmGlobal.engineData.mapUnits)
-            Case 0
+            Case RAMP_TYPE_RPM
                 ecuUnitsToRamp = data
-            Case 4
+            Case RAMP_TYPE_SPEED
                 ecuUnitsToRamp = ecuUnitsToSpeed(data)
-            Case 1
+            Case RAMP_TYPE_TIME
                 ecuUnitsToRamp = ecuUnitsToTime(data)
-            Case 2
+            Case RAMP_TYPE_TPS
                 ecuUnitsToRamp = ecuUnitsToPercent(data)
-            Case 5
+            Case RAMP_TYPE_TEMP
                 ecuUnitsToRamp = ecuUnitsToTemperature(data)
             Case Else
                 ecuUnitsToRamp = 0
@@ -1629,7 +1629,7 @@ Public Class frmStage
         ' default values
         System.Diagnostics.Debug.Print("setDefaults")
         Select Case frmGlobal.engineData.stage(j).rampType
-            Case 3
+            Case RAMP_TYPE_MAP
                 frmGlobal.engineData.stage(j).rampStart = pressureToEcuUnits(10, _
                                                                              frmGlobal.engineData.mapType, _
                                                                              frmGlobal.engineData.mapUnits)
@@ -1637,25 +1637,25 @@ Public Class frmStage
                                                                            frmGlobal.engineData.mapType, _
                                                                            frmGlobal.engineData.mapUnits)
 
-            Case 0
+            Case RAMP_TYPE_RPM
                 frmGlobal.engineData.stage(j).rampStart = 1000
                 frmGlobal.engineData.stage(j).rampEnd = 5000
 
-            Case 4
+            Case RAMP_TYPE_SPEED
                 frmGlobal.engineData.stage(j).rampStart = speedToEcuUnits(10)
                 frmGlobal.engineData.stage(j).rampEnd = speedToEcuUnits(100)
 
-            Case 1
+            Case RAMP_TYPE_TIME
                 ' reset time
                 frmGlobal.engineData.stage(j).rampStart = timeToEcuUnits(0)
                 frmGlobal.engineData.stage(j).rampEnd = timeToEcuUnits(10)
                 frmGlobal.engineData.stage(j).rampTimeType = frmGlobal.RAMP_TIME_RESET
 
-            Case 2
+            Case RAMP_TYPE_TPS
                 ' reset ramp scale
                 frmGlobal.engineData.stage(j).rampStart = percentToEcuUnits(50)
                 frmGlobal.engineData.stage(j).rampEnd = percentToEcuUnits(100)
-            Case 5
+            Case RAMP_TYPE_TEMP
                 frmGlobal.engineData.stage(j).rampStart = temperatureToEcuUnits(500)
                 frmGlobal.engineData.stage(j).rampEnd = temperatureToEcuUnits(1500)
             Case Else
