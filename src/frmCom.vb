@@ -87,10 +87,9 @@ Module frmCom
 
         Debug.Print("Build Date " & CStr(buildDate(0)) & "-" & CStr(buildDate(1)) & "-" & CStr(buildDate(2)))
 
-        ' Only version 1, 10, 0 keeps ecuOnline. Any other version leaves ecuFoundFlag set but
-        ' takes the tool offline. The expected numbers also appear in the message below, so change
-        ' both together.
-        If data(3) = 1 And data(4) = 10 And data(5) = 0 Then
+        ' Only firmware of this program's own version keeps ecuOnline. Any other version leaves
+        ' ecuFoundFlag set but takes the tool offline.
+        If data(3) = versionMajor And data(4) = versionMinor And data(5) = versionBuild Then
             If displayMessageFlag Then
                 frmMain.myMsgBox("Controller Found!", myMsgBoxType.Ok)
             End If
@@ -99,7 +98,7 @@ Module frmCom
                 System.Media.SystemSounds.Asterisk.Play()
                 strTemp = "Controller Found!" & vbCrLf & vbCrLf
                 strTemp = strTemp & "Incorrect Firmware Version!" & vbCrLf & vbCrLf & "Expecting V"
-                strTemp = strTemp & CStr(1) & "." & padZeros(10, 2) & "." & padZeros(0, 2)
+                strTemp = strTemp & versionString
                 strTemp = strTemp & vbCrLf & "Found: V" & CStr(data(3)) & "." & padZeros(data(4), 2) & "." & padZeros(data(5), 2)
                 frmMain.myMsgBox(strTemp, myMsgBoxType.Ok)
             End If

@@ -24,7 +24,7 @@ Module frmGlobal
     Public dataChangedFlag As Boolean       'if the data has been changed on the screen (ram)
 
     'misc global variables
-    Public versionString As String = CStr(versionMajor) & "." & padZeros(versionMinor, 2) & "." & padZeros(0, 2)    'used for current version of software, & name of used firmware fiile
+    Public versionString As String = CStr(versionMajor) & "." & padZeros(versionMinor, 2) & "." & padZeros(versionBuild, 2)    'used for current version of software, & name of used firmware fiile
     ''' <summary>
     ''' The file name includes versionString, so each version reads and writes its own config file,
     ''' for example nxMonitor.1.10.00.cfg.

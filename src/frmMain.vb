@@ -805,15 +805,15 @@ Public Class frmMain
                 ' The 27 trailing spaces make sure the tag reaches 50 characters. The fixed part
                 ' "Nitrous Express File (V1.1) v" is 29 characters, so even an empty versionString
                 ' gives 56 characters. Anything past 50 is cut off by the next line.
-                myTag = "Nitrous Express File (" & "V" & 1 & "." & 1 & ") " & "v" & versionString & "                           "
+                myTag = "Nitrous Express File (" & "V" & PED_FILE_VERSION_MAJOR & "." & PED_FILE_VERSION_MINOR & ") " & "v" & versionString & "                           "
                 w.Write(myTag.ToCharArray(), 0, 50)
 
                 'Fill out remainder of tag, etc
                 w.Write(ChrW(26))
                 ' The sub version controls whether ReadData_V_1 expects the EGT block. A value of
                 ' 0 skips those fields and calls initTemp() instead.
-                w.Write(CByte(1)) 'file version
-                w.Write(CByte(1)) 'file sub version
+                w.Write(CByte(PED_FILE_VERSION_MAJOR)) 'file version
+                w.Write(CByte(PED_FILE_VERSION_MINOR)) 'file sub version
                 w.Write(CByte(&HAA))
 
                 ' The Write overload is chosen by the declared type of each engineData field. So
@@ -1308,9 +1308,9 @@ Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' The layout is four Int32 values (1, 10, 0, monitor count), then 7 records of five Int32
-    ''' values and a Boolean. That is 16 + 7 × 21 = 163 bytes, followed by two length-prefixed
-    ''' strings.
+    ''' The layout is four Int32 values (versionMajor, versionMinor, 0, monitor count), then 7
+    ''' records of five Int32 values and a Boolean. That is 16 + 7 × 21 = 163 bytes, followed by
+    ''' two length-prefixed strings.
     ''' </summary>
     Public Sub ReadConfigFile()
         Dim fileName As String
@@ -1332,7 +1332,7 @@ Public Class frmMain
 
                 ' A header that does not match leaves saveWindow unchanged. Only an exception
                 ' resets the positions and the config.
-                If (siVersionMajor = 1) And (siVersionMinor = 10) And (siReserved = 0) Then
+                If (siVersionMajor = versionMajor) And (siVersionMinor = versionMinor) And (siReserved = 0) Then
 
                     monitorCount = r.ReadInt32()
 
@@ -1379,20 +1379,14 @@ Public Class frmMain
 
         Dim fs As New FileInfo(FileName)
 
-        Dim tempInt As Integer
-
         ' Create the writer for data.
         Using w As BinaryWriter = New BinaryWriter(fs.OpenWrite())
 
             ' These three values must match the header check in ReadConfigFile, or the whole file
             ' is ignored on load.
-            tempInt = 1
-            w.Write(tempInt)
-
-            tempInt = 10
-            w.Write(tempInt)
-            tempInt = 0
-            w.Write(tempInt)
+            w.Write(versionMajor)
+            w.Write(versionMinor)
+            w.Write(0)
 
             w.Write(System.Windows.Forms.SystemInformation.MonitorCount)
             For x = 0 To 6
