@@ -14,9 +14,6 @@ Public Class MyStringBox
 
     End Sub
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
-        Dim keyInput As String = e.KeyChar.ToString
-        Dim returnval As Boolean = True
-
         If e.KeyChar = Chr(13) Then           'Enter Key
             e.Handled = True
             Call SendKeys.Send("{TAB}")    'send TAB
@@ -24,7 +21,7 @@ Public Class MyStringBox
             e.Handled = True
         End If
         'the default which you normally don't need to care about
-        If returnval Then MyBase.OnKeyPress(e)
+        MyBase.OnKeyPress(e)
 
     End Sub
 End Class

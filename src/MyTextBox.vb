@@ -1,6 +1,3 @@
-Imports System
-Imports System.IO.Ports
-
 ''' <summary>
 ''' Numeric text box holding a Single kept between myMinValue and myMaxValue, by default 0 to 100
 ''' shown as "F1".
@@ -81,7 +78,6 @@ Public Class MyTextBox
         ' for us: - sign is allowed also .
 
         Dim keyInput As String = e.KeyChar.ToString
-        Dim returnval As Boolean = True
 
         If Char.IsDigit(e.KeyChar) Then
             'digits are OK
@@ -106,7 +102,7 @@ Public Class MyTextBox
         End If
 
         'the default which you normally don't need to care about
-        If returnval Then MyBase.OnKeyPress(e)
+        MyBase.OnKeyPress(e)
 
     End Sub
     ''' <summary>

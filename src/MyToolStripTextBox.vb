@@ -16,12 +16,9 @@ Public Class MyToolStripTextBox
         ' for us: - sign is allowed also .
 
         Dim keyInput As String = e.KeyChar.ToString
-        ' returnval is always True, so the base handler always runs. Setting e.Handled is what
-        ' blocks a character.
-        Dim returnval As Boolean = True
 
-        ' Only single characters are checked, not their position or count, so text such as "1-2.."
-        ' can still be typed.
+        ' Setting e.Handled is what blocks a character. Only single characters are checked, not
+        ' their position or count, so text such as "1-2.." can still be typed.
         If Char.IsDigit(e.KeyChar) Then
             'digits are OK
         ElseIf keyInput.Equals(numberDecimalSeparator) OrElse keyInput.Equals(numberGroupSeparator) Then
@@ -42,7 +39,7 @@ Public Class MyToolStripTextBox
         End If
 
         'the default which you normally don't need to care about
-        If returnval Then MyBase.OnKeyPress(e)
+        MyBase.OnKeyPress(e)
 
     End Sub
 

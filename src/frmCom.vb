@@ -431,7 +431,6 @@ Module frmCom
     Public Function readStage(ByVal index As Byte) As comStatus
         Dim x, k As Integer
         Dim flag1 As Boolean
-        Dim z As Byte
         Dim i As Integer
 
         readStage = comStatus.ok
@@ -517,7 +516,6 @@ Module frmCom
     Public Function writeStage(ByVal index As Byte) As Boolean
 
         Dim x As Integer
-        Dim z As Byte
         Dim i, ii As Integer
 
         writeStage = False

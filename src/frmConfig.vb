@@ -691,7 +691,6 @@ Public Class frmConfig
         Dim newFormat As String
         Dim newMax As Single
         Dim newMin As Single
-        Dim myText As MyTextBox
 
         ' These are the bounds per sensor type and unit code. The unit 1 limits are the unit 0
         ' limits times the 6.8947 factor used in correctMap: 300 × 6.8947 ≈ 2068, and 4361 ×
@@ -722,8 +721,7 @@ Public Class frmConfig
         ' Only boxes 0 to 3 hold pressures. Box 4 is the timeout and keeps its F2 format and 0 to
         ' 2 bounds.
         For i = 0 To 3
-            myText = mapText(i)
-            With myText
+            With mapText(i)
                 .myFormat = newFormat
                 .myMaxValue = newMax
                 .myMinValue = newMin

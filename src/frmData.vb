@@ -1,7 +1,5 @@
 Option Explicit On
 
-Imports System.Windows.Forms
-
 Public Class frmData
     Private setupFlag As Boolean = True
     Private myRow As Integer

@@ -1,8 +1,4 @@
 Imports System.IO
-Imports System
-Imports System.IO.Ports
-Imports System.Drawing
-Imports System.Convert
 
 Module frmGlobal
 
@@ -260,17 +256,6 @@ Module frmGlobal
     Public Sub initData()                                               'initalize the engine data file
         Dim i As Integer
         Dim j As Integer
-        Dim k As Integer
-        Dim l As Integer
-        Dim m As Integer
-        Dim n As Integer
-        Dim o As Integer
-        Dim p As Integer
-        Dim q As Integer
-        Dim r As Integer
-        Dim s As Integer
-        Dim t As Integer
-        Dim u As Integer
 
         startUpDirectory = My.Application.Info.DirectoryPath
 
@@ -403,8 +388,7 @@ Module frmGlobal
         ReDim realTimeData.solenoidTime(2)
         ReDim realTimeData.solenoidValue(2)
 
-        n = 0
-        With realTimeData.solenoidPercent(n)
+        With realTimeData.solenoidPercent(0)
             .name = "Stage #1: Percent N2O"
             .cal = 0
             .formatStr = "F1"
@@ -414,24 +398,21 @@ Module frmGlobal
             .offString = ""
         End With
 
-        m = 0
-        With realTimeData.solenoidArm(m)
+        With realTimeData.solenoidArm(0)
             .name = "Stage #1: Input #2"
             .enable = True
             .onString = "Armed"
             .offString = "Not Armed"
         End With
 
-        m = 0
-        With realTimeData.solenoidGear(m)
+        With realTimeData.solenoidGear(0)
             .name = "Stage #1: Gear Lockout"
             .enable = True
             .onString = "Armed"
             .offString = "Not Armed"
         End With
 
-        o = 1
-        With realTimeData.solenoidPercent(o)
+        With realTimeData.solenoidPercent(1)
             .name = "Stage #2: Percent N2O"
             .cal = 0
             .formatStr = "F1"
@@ -441,24 +422,21 @@ Module frmGlobal
             .offString = ""
         End With
 
-        p = 1
-        With realTimeData.solenoidArm(p)
+        With realTimeData.solenoidArm(1)
             .name = "Stage #2: Input #2"
             .enable = True
             .onString = "Armed"
             .offString = "Not Armed"
         End With
 
-        p = 1
-        With realTimeData.solenoidGear(p)
+        With realTimeData.solenoidGear(1)
             .name = "Stage #2: Gear Lockout"
             .enable = True
             .onString = "Armed"
             .offString = "Not Armed"
         End With
 
-        q = 2
-        With realTimeData.solenoidPercent(q)
+        With realTimeData.solenoidPercent(2)
             .name = "Stage #3: Percent N2O  (Fuel)"
             .cal = 0
             .formatStr = "F1"
@@ -468,16 +446,14 @@ Module frmGlobal
             .offString = ""
         End With
 
-        q = 2
-        With realTimeData.solenoidArm(q)
+        With realTimeData.solenoidArm(2)
             .name = "Stage #3: Input #2"
             .enable = True
             .onString = "Armed"
             .offString = "Not Armed"
         End With
 
-        q = 2
-        With realTimeData.solenoidGear(q)
+        With realTimeData.solenoidGear(2)
             .name = "Stage #3: Gear Lockout"
             .enable = True
             .onString = "Armed"

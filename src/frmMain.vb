@@ -1184,8 +1184,6 @@ Public Class frmMain
     '==========================================================================================================================================================
 
     Private Sub menuDiagnostics_click(ByVal sender As Object, ByVal e As EventArgs)
-        Dim myReturn As myMsgBoxAnswer
-
         closeAllWindows()
 
         If (usbDriverLoadedFlag = True) And (ecuOnline = True) Then
@@ -1429,7 +1427,6 @@ Public Class frmMain
     Public Sub Delay(ByVal delayTimeInTenthsOfSeconds As Integer)
 
         delayTimer.Interval = 100
-        Dim abortFlag As Boolean = False
 
         delayTimerCount = 0
         delayTimer.Enabled = True
@@ -1490,7 +1487,6 @@ Public Class frmMain
     Public Sub DelayMs(ByVal delayTimeInMs As Integer)
 
         Timer3.Interval = 1
-        Dim abortFlag As Boolean = False
 
         timer3Count = 0
         Timer3.Enabled = True

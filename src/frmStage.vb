@@ -561,10 +561,9 @@ Public Class frmStage
     Private Sub setupLables()
 
         Dim s As String
-        Dim i As Integer = myIndex
 
         ' default values
-        Select Case frmGlobal.engineData.stage(i).rampType
+        Select Case frmGlobal.engineData.stage(myIndex).rampType
             Case RAMP_TYPE_MAP
 
                 ' update units string - only available to metric!
@@ -913,7 +912,6 @@ Public Class frmStage
         ' outside the graph
 
         ' monitor engine data and display on screen
-        Dim myByte As Byte
         Dim s As String = ""
         Dim updateGraphNeededFlag As Boolean
 
@@ -1362,11 +1360,10 @@ Public Class frmStage
         ' to data final
 
         Dim z As Short
-        Dim stageIndex As Integer = myIndex
         Dim N As Integer
         Dim R As Single
 
-        N = UBound(frmGlobal.engineData.stage(stageIndex).rampArray)
+        N = UBound(frmGlobal.engineData.stage(myIndex).rampArray)
 
         ' The step per point is stored in z, a Short, so it is rounded to a whole number and never
         ' falls below 1. This keeps the ramp always rising from rampStart. With N = 20, a range of
@@ -1374,29 +1371,28 @@ Public Class frmStage
         ' and is raised to 1, so the last point lands at 1020. A rampEnd below rampStart also ends
         ' up with a step of 1. rampEnd is then overwritten with the last point, so it can differ
         ' from the value typed.
-        R = (frmGlobal.engineData.stage(stageIndex).rampEnd - frmGlobal.engineData.stage(stageIndex).rampStart) / N
+        R = (frmGlobal.engineData.stage(myIndex).rampEnd - frmGlobal.engineData.stage(myIndex).rampStart) / N
 
         z = R
         If z < 1 Then z = 1
 
         For i = 0 To N
             R = z * i
-            frmGlobal.engineData.stage(stageIndex).rampArray(i) = frmGlobal.engineData.stage(stageIndex).rampStart + R
+            frmGlobal.engineData.stage(myIndex).rampArray(i) = frmGlobal.engineData.stage(myIndex).rampStart + R
         Next i
 
         ' update final ramp value
-        frmGlobal.engineData.stage(stageIndex).rampEnd = frmGlobal.engineData.stage(stageIndex).rampArray(UBound(frmGlobal.engineData.stage(stageIndex).rampArray))
+        frmGlobal.engineData.stage(myIndex).rampEnd = frmGlobal.engineData.stage(myIndex).rampArray(UBound(frmGlobal.engineData.stage(myIndex).rampArray))
     End Sub
 
     Private Sub ResetButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ResetButton.Click
 
         ' set solenoid array to linear ramp based on start and end percentages
         Dim y As Single                                                                     ' offset value 
-        Dim stageIndex As Integer = myIndex
         Dim N As Integer
 
         ' find slope between start and end and scale data based on ramp length
-        N = UBound(frmGlobal.engineData.stage(stageIndex).percentArray)
+        N = UBound(frmGlobal.engineData.stage(myIndex).percentArray)
 
         ' set undo for reset
         undoSave()
@@ -1405,8 +1401,8 @@ Public Class frmStage
         ' and N = 20, each step adds 10. The undo snapshot is taken before this, so Reset can be
         ' undone.
         For i = 0 To N
-            y = (frmGlobal.engineData.stage(stageIndex).percentEnd - frmGlobal.engineData.stage(stageIndex).percentStart) / N * i
-            frmGlobal.engineData.stage(stageIndex).percentArray(i) = frmGlobal.engineData.stage(stageIndex).percentStart + y
+            y = (frmGlobal.engineData.stage(myIndex).percentEnd - frmGlobal.engineData.stage(myIndex).percentStart) / N * i
+            frmGlobal.engineData.stage(myIndex).percentArray(i) = frmGlobal.engineData.stage(myIndex).percentStart + y
         Next i
 
         ' update graph
@@ -1430,33 +1426,32 @@ Public Class frmStage
 
         If setupFlag = False Then
             ans = False
-            Dim j As Integer = myIndex
             Select Case myTextIndex
                 Case 0
                     myByte = percentToEcuUnits(myValue)
-                    If frmGlobal.engineData.stage(j).percentStart <> myByte Then
-                        frmGlobal.engineData.stage(j).percentStart = myByte
-                        frmGlobal.engineData.stage(j).percentArray(0) = myByte
+                    If frmGlobal.engineData.stage(myIndex).percentStart <> myByte Then
+                        frmGlobal.engineData.stage(myIndex).percentStart = myByte
+                        frmGlobal.engineData.stage(myIndex).percentArray(0) = myByte
                         ans = True
                     End If
                 Case 1
                     myByte = percentToEcuUnits(myValue)
-                    If frmGlobal.engineData.stage(j).percentEnd <> myByte Then
-                        frmGlobal.engineData.stage(j).percentEnd = myByte
-                        frmGlobal.engineData.stage(j).percentArray(UBound(frmGlobal.engineData.stage(j).percentArray)) = myByte
+                    If frmGlobal.engineData.stage(myIndex).percentEnd <> myByte Then
+                        frmGlobal.engineData.stage(myIndex).percentEnd = myByte
+                        frmGlobal.engineData.stage(myIndex).percentArray(UBound(frmGlobal.engineData.stage(myIndex).percentArray)) = myByte
                         ans = True
                     End If
                 Case 2
                     myByte = rampToEcuUnits(myValue)
-                    If frmGlobal.engineData.stage(j).rampStart <> myByte Then
-                        frmGlobal.engineData.stage(j).rampStart = myByte
+                    If frmGlobal.engineData.stage(myIndex).rampStart <> myByte Then
+                        frmGlobal.engineData.stage(myIndex).rampStart = myByte
                         computeRamp()
                         ans = True
                     End If
                 Case 3
                     myByte = rampToEcuUnits(myValue)
-                    If frmGlobal.engineData.stage(j).rampEnd <> myByte Then
-                        frmGlobal.engineData.stage(j).rampEnd = myByte
+                    If frmGlobal.engineData.stage(myIndex).rampEnd <> myByte Then
+                        frmGlobal.engineData.stage(myIndex).rampEnd = myByte
                         computeRamp()
                         ans = True
                     End If
@@ -1562,11 +1557,10 @@ Public Class frmStage
     Private Sub freqCombo_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles freqCombo.SelectedIndexChanged
 
         If setupFlag = False Then
-            Dim j As Integer = myIndex
             ' Comparing with the stored value means loadData setting SelectedIndex does not write
             ' back to the controller. The other combo and text handlers follow the same rule.
-            If frmGlobal.engineData.stage(j).solenoidFreqType <> freqCombo.SelectedIndex Then
-                frmGlobal.engineData.stage(j).solenoidFreqType = freqCombo.SelectedIndex
+            If frmGlobal.engineData.stage(myIndex).solenoidFreqType <> freqCombo.SelectedIndex Then
+                frmGlobal.engineData.stage(myIndex).solenoidFreqType = freqCombo.SelectedIndex
                 com.writeStage(myIndex)
 
             End If
@@ -1575,9 +1569,8 @@ Public Class frmStage
 
     Private Sub rampTypeCombo_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rampTypeCombo.SelectedIndexChanged
         If setupFlag = False Then
-            Dim j As Integer = myIndex
-            If frmGlobal.engineData.stage(j).rampType <> rampTypeCombo.SelectedIndex Then
-                frmGlobal.engineData.stage(j).rampType = rampTypeCombo.SelectedIndex
+            If frmGlobal.engineData.stage(myIndex).rampType <> rampTypeCombo.SelectedIndex Then
+                frmGlobal.engineData.stage(myIndex).rampType = rampTypeCombo.SelectedIndex
 
                 ' setDefaults must run before loadData so the new ramp points are shown. It must
                 ' also run before the write so the controller receives them together with the new
@@ -1592,9 +1585,8 @@ Public Class frmStage
 
     Private Sub firstGearCombo_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles firstGearCombo.SelectedIndexChanged
         If setupFlag = False Then
-            Dim j As Integer = myIndex
-            If frmGlobal.engineData.stage(j).firstGearResetType <> firstGearCombo.SelectedIndex Then
-                frmGlobal.engineData.stage(j).firstGearResetType = firstGearCombo.SelectedIndex
+            If frmGlobal.engineData.stage(myIndex).firstGearResetType <> firstGearCombo.SelectedIndex Then
+                frmGlobal.engineData.stage(myIndex).firstGearResetType = firstGearCombo.SelectedIndex
                 com.writeStage(myIndex)
             End If
         End If
@@ -1624,44 +1616,42 @@ Public Class frmStage
     ''' </summary>
     Private Sub setDefaults()
 
-        Dim j As Integer = myIndex
-
         ' default values
         System.Diagnostics.Debug.Print("setDefaults")
-        Select Case frmGlobal.engineData.stage(j).rampType
+        Select Case frmGlobal.engineData.stage(myIndex).rampType
             Case RAMP_TYPE_MAP
-                frmGlobal.engineData.stage(j).rampStart = pressureToEcuUnits(10, _
+                frmGlobal.engineData.stage(myIndex).rampStart = pressureToEcuUnits(10, _
                                                                              frmGlobal.engineData.mapType, _
                                                                              frmGlobal.engineData.mapUnits)
-                frmGlobal.engineData.stage(j).rampEnd = pressureToEcuUnits(20, _
+                frmGlobal.engineData.stage(myIndex).rampEnd = pressureToEcuUnits(20, _
                                                                            frmGlobal.engineData.mapType, _
                                                                            frmGlobal.engineData.mapUnits)
 
             Case RAMP_TYPE_RPM
-                frmGlobal.engineData.stage(j).rampStart = 1000
-                frmGlobal.engineData.stage(j).rampEnd = 5000
+                frmGlobal.engineData.stage(myIndex).rampStart = 1000
+                frmGlobal.engineData.stage(myIndex).rampEnd = 5000
 
             Case RAMP_TYPE_SPEED
-                frmGlobal.engineData.stage(j).rampStart = speedToEcuUnits(10)
-                frmGlobal.engineData.stage(j).rampEnd = speedToEcuUnits(100)
+                frmGlobal.engineData.stage(myIndex).rampStart = speedToEcuUnits(10)
+                frmGlobal.engineData.stage(myIndex).rampEnd = speedToEcuUnits(100)
 
             Case RAMP_TYPE_TIME
                 ' reset time
-                frmGlobal.engineData.stage(j).rampStart = timeToEcuUnits(0)
-                frmGlobal.engineData.stage(j).rampEnd = timeToEcuUnits(10)
-                frmGlobal.engineData.stage(j).rampTimeType = frmGlobal.RAMP_TIME_RESET
+                frmGlobal.engineData.stage(myIndex).rampStart = timeToEcuUnits(0)
+                frmGlobal.engineData.stage(myIndex).rampEnd = timeToEcuUnits(10)
+                frmGlobal.engineData.stage(myIndex).rampTimeType = frmGlobal.RAMP_TIME_RESET
 
             Case RAMP_TYPE_TPS
                 ' reset ramp scale
-                frmGlobal.engineData.stage(j).rampStart = percentToEcuUnits(50)
-                frmGlobal.engineData.stage(j).rampEnd = percentToEcuUnits(100)
+                frmGlobal.engineData.stage(myIndex).rampStart = percentToEcuUnits(50)
+                frmGlobal.engineData.stage(myIndex).rampEnd = percentToEcuUnits(100)
             Case RAMP_TYPE_TEMP
-                frmGlobal.engineData.stage(j).rampStart = temperatureToEcuUnits(500)
-                frmGlobal.engineData.stage(j).rampEnd = temperatureToEcuUnits(1500)
+                frmGlobal.engineData.stage(myIndex).rampStart = temperatureToEcuUnits(500)
+                frmGlobal.engineData.stage(myIndex).rampEnd = temperatureToEcuUnits(1500)
             Case Else
                 ' reset ramp scale
-                frmGlobal.engineData.stage(j).rampStart = 0
-                frmGlobal.engineData.stage(j).rampEnd = 10
+                frmGlobal.engineData.stage(myIndex).rampStart = 0
+                frmGlobal.engineData.stage(myIndex).rampEnd = 10
         End Select
         computeRamp()
 
@@ -1690,22 +1680,20 @@ Public Class frmStage
         Dim myTextIndex As Integer = CInt(CType(sender, MyTextBox).Tag)
         If setupFlag = False Then
 
-            Dim j As Integer
             Dim ans As Boolean
             ' The text boxes limit these values to 0..20000, which fits a Short.
             Dim myByte As Short = firstGearText(myTextIndex).myValue
 
             ans = False
-            j = myIndex
             Select Case myTextIndex
                 Case 0
-                    If frmGlobal.engineData.stage(j).firstGearRpm <> myByte Then
-                        frmGlobal.engineData.stage(j).firstGearRpm = myByte
+                    If frmGlobal.engineData.stage(myIndex).firstGearRpm <> myByte Then
+                        frmGlobal.engineData.stage(myIndex).firstGearRpm = myByte
                         ans = True
                     End If
                 Case 1
-                    If frmGlobal.engineData.stage(j).firstGearRpmDrop <> myByte Then
-                        frmGlobal.engineData.stage(j).firstGearRpmDrop = myByte
+                    If frmGlobal.engineData.stage(myIndex).firstGearRpmDrop <> myByte Then
+                        frmGlobal.engineData.stage(myIndex).firstGearRpmDrop = myByte
                         ans = True
                     End If
             End Select
@@ -1722,12 +1710,10 @@ Public Class frmStage
     Private Sub armCombo_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles armCombo.SelectedIndexChanged
 
         If setupFlag = False Then
-            Dim myIndex1 As Integer
             Dim myValue As Byte
-            myIndex1 = myIndex
             myValue = armCombo.SelectedIndex
-            If frmGlobal.engineData.stage(myIndex1).armType <> myValue Then
-                frmGlobal.engineData.stage(myIndex1).armType = myValue
+            If frmGlobal.engineData.stage(myIndex).armType <> myValue Then
+                frmGlobal.engineData.stage(myIndex).armType = myValue
                 com.writeStage(myIndex)
                 If frmData.Visible Then frmData.setupForm()
 
@@ -1761,12 +1747,11 @@ Public Class frmStage
     Private Sub undoSave()
 
         Dim i As Integer
-        Dim j As Integer = myIndex
 
         undoButton.Enabled = True
         undoFlag(undoCounter) = True
-        For i = 0 To UBound(frmGlobal.engineData.stage(j).percentArray)
-            undoArray(i, undoCounter) = frmGlobal.engineData.stage(j).percentArray(i)
+        For i = 0 To UBound(frmGlobal.engineData.stage(myIndex).percentArray)
+            undoArray(i, undoCounter) = frmGlobal.engineData.stage(myIndex).percentArray(i)
         Next i
 
         ' set index for next undo
@@ -1782,7 +1767,6 @@ Public Class frmStage
     Private Sub undo()
 
         Dim i As Integer
-        Dim j As Integer = myIndex
 
         If undoCounter = 0 Then
             undoCounter = UBound(undoFlag)
@@ -1793,12 +1777,12 @@ Public Class frmStage
         If undoFlag(undoCounter) = True Then
             undoFlag(undoCounter) = False
 
-            For i = 0 To UBound(frmGlobal.engineData.stage(j).percentArray)
-                frmGlobal.engineData.stage(j).percentArray(i) = undoArray(i, undoCounter)
+            For i = 0 To UBound(frmGlobal.engineData.stage(myIndex).percentArray)
+                frmGlobal.engineData.stage(myIndex).percentArray(i) = undoArray(i, undoCounter)
             Next i
         End If
-        frmGlobal.engineData.stage(j).percentStart = frmGlobal.engineData.stage(j).percentArray(0)
-        frmGlobal.engineData.stage(j).percentEnd = frmGlobal.engineData.stage(j).percentArray(UBound(frmGlobal.engineData.stage(j).percentArray))
+        frmGlobal.engineData.stage(myIndex).percentStart = frmGlobal.engineData.stage(myIndex).percentArray(0)
+        frmGlobal.engineData.stage(myIndex).percentEnd = frmGlobal.engineData.stage(myIndex).percentArray(UBound(frmGlobal.engineData.stage(myIndex).percentArray))
         loadData()
         com.writeStage(myIndex)
         Me.Refresh()
@@ -1827,11 +1811,10 @@ Public Class frmStage
             ' convert to ecu units
             Dim myByte As Short = lambdaToEcuUnits(closedLoopText.myValue, False)
 
-            Dim j As Integer = myIndex
             ' loadData passes the same False flag to ecuUnitsToLambda. Both calls must match for
             ' the shown setpoint to round trip.
-            If frmGlobal.engineData.stage(j).closedLoopSetPoint <> myByte Then
-                frmGlobal.engineData.stage(j).closedLoopSetPoint = myByte
+            If frmGlobal.engineData.stage(myIndex).closedLoopSetPoint <> myByte Then
+                frmGlobal.engineData.stage(myIndex).closedLoopSetPoint = myByte
                 com.writeStage(myIndex)
             End If
 
@@ -1845,9 +1828,8 @@ Public Class frmStage
             Dim myByte As Short
             myByte = percentToEcuUnits(digitalOutputText.myValue)
 
-            Dim j As Integer = myIndex
-            If frmGlobal.engineData.stage(j).digitalOutputPercent <> myByte Then
-                frmGlobal.engineData.stage(j).digitalOutputPercent = myByte
+            If frmGlobal.engineData.stage(myIndex).digitalOutputPercent <> myByte Then
+                frmGlobal.engineData.stage(myIndex).digitalOutputPercent = myByte
                 com.writeStage(myIndex)
 
             End If

@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-
 ''' <summary>
 ''' Values start at 1, so a zero-initialised variable matches no member.
 ''' </summary>
