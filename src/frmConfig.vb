@@ -887,13 +887,13 @@ Public Class frmConfig
 
     End Sub
 
-    Private Sub frmStage_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub frmConfig_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         windowWithFocus = frmConfigWindowNumber
 
 
     End Sub
 
-    Private Sub frmStage_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
+    Private Sub frmConfig_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
         windowWithFocus = frmMainWindowNumber
     End Sub
 
@@ -902,7 +902,7 @@ Public Class frmConfig
     ''' close is cancelled and the form only hidden, so this instance and its runtime controls
     ''' remain for setupWindow to show again.
     ''' </summary>
-    Private Sub frmStage_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmConfig_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If e.CloseReason = CloseReason.UserClosing Then
             saveWindow(windowNumber).open = False
         End If
@@ -947,7 +947,7 @@ Public Class frmConfig
         End If
     End Sub
 
-    Private Sub frmStage_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
+    Private Sub frmConfig_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
         SaveFormPosition()
         Me.Refresh()
 
@@ -1635,20 +1635,20 @@ Public Class frmConfig
 
     End Sub
     Private Sub controllerComboSelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim unitsCode As Byte
+        Dim typeCode As Byte
 
         If setupFlag = True Then
             Exit Sub
         End If
 
 
-        unitsCode = CByte(controllerCombo.SelectedIndex)
+        typeCode = CByte(controllerCombo.SelectedIndex)
 
-        If engineData.controllerType <> unitsCode Then
+        If engineData.controllerType <> typeCode Then
 
             ' controllerType is the combo index. frmMain.setupControllerType runs only after the
             ' write.
-            engineData.controllerType = unitsCode
+            engineData.controllerType = typeCode
             com.writeConfig()
             frmMain.setupControllerType()
         End If
@@ -1718,20 +1718,20 @@ Public Class frmConfig
 
     End Sub
     Private Sub mapComboSelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim unitsCode As Byte
+        Dim typeCode As Byte
 
         If setupFlag = True Then
             Exit Sub
         End If
 
 
-        unitsCode = CByte(mapCombo.SelectedIndex)
+        typeCode = CByte(mapCombo.SelectedIndex)
 
-        If engineData.mapType <> unitsCode Then
+        If engineData.mapType <> typeCode Then
 
             ' A type change does not call correctMap, so the range limits keep their stored
             ' values.
-            engineData.mapType = unitsCode
+            engineData.mapType = typeCode
             pickMapCalValues(engineData.mapType, engineData.mapUnits)
             com.writeConfig()
             setupMapRanges()

@@ -575,15 +575,15 @@ Public Class frmData
 
     End Sub
 
-    Private Sub frmStage_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub frmData_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         frmGlobal.windowWithFocus = frmDataWindowNumber
     End Sub
 
-    Private Sub frmStage_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
+    Private Sub frmData_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
         frmGlobal.windowWithFocus = frmMainWindowNumber
     End Sub
 
-    Private Sub frmStage_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmData_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Only a close by the user marks the window as closed. Other close reasons keep it
         ' recorded as open, so it can be restored.
         If e.CloseReason = CloseReason.UserClosing Then
@@ -629,7 +629,7 @@ Public Class frmData
         moveForm()
     End Sub
 
-    Private Sub frmStage_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
+    Private Sub frmData_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
         Debug.Print(Me.Width & " " & Me.Height)
         SaveFormPosition()
         Me.Refresh()

@@ -53,11 +53,11 @@ Public Class frmExtra
     End Sub
 
 
-    Private Sub frmStage_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub frmExtra_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
         windowWithFocus = frmExtraWindowNumber
     End Sub
 
-    Private Sub frmStage_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
+    Private Sub frmExtra_Deactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
         windowWithFocus = frmMainWindowNumber
     End Sub
 
@@ -65,7 +65,7 @@ Public Class frmExtra
     ''' <summary>
     ''' Only a user close clears the open flag. The window state is saved for every close reason.
     ''' </summary>
-    Private Sub frmStage_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmExtra_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If e.CloseReason = CloseReason.UserClosing Then
             saveWindow(windowNumber).open = False
         End If

@@ -1422,36 +1422,36 @@ Public Class frmStage
         Dim ans As Boolean
         Dim myTextIndex As Integer = CInt(CType(sender, MyTextBox).Tag)
         Dim myValue As Single = CType(sender, MyTextBox).myValue
-        Dim myByte As Short
+        Dim newValue As Short
 
         If setupFlag = False Then
             ans = False
             Select Case myTextIndex
                 Case 0
-                    myByte = percentToEcuUnits(myValue)
-                    If frmGlobal.engineData.stage(myIndex).percentStart <> myByte Then
-                        frmGlobal.engineData.stage(myIndex).percentStart = myByte
-                        frmGlobal.engineData.stage(myIndex).percentArray(0) = myByte
+                    newValue = percentToEcuUnits(myValue)
+                    If frmGlobal.engineData.stage(myIndex).percentStart <> newValue Then
+                        frmGlobal.engineData.stage(myIndex).percentStart = newValue
+                        frmGlobal.engineData.stage(myIndex).percentArray(0) = newValue
                         ans = True
                     End If
                 Case 1
-                    myByte = percentToEcuUnits(myValue)
-                    If frmGlobal.engineData.stage(myIndex).percentEnd <> myByte Then
-                        frmGlobal.engineData.stage(myIndex).percentEnd = myByte
-                        frmGlobal.engineData.stage(myIndex).percentArray(UBound(frmGlobal.engineData.stage(myIndex).percentArray)) = myByte
+                    newValue = percentToEcuUnits(myValue)
+                    If frmGlobal.engineData.stage(myIndex).percentEnd <> newValue Then
+                        frmGlobal.engineData.stage(myIndex).percentEnd = newValue
+                        frmGlobal.engineData.stage(myIndex).percentArray(UBound(frmGlobal.engineData.stage(myIndex).percentArray)) = newValue
                         ans = True
                     End If
                 Case 2
-                    myByte = rampToEcuUnits(myValue)
-                    If frmGlobal.engineData.stage(myIndex).rampStart <> myByte Then
-                        frmGlobal.engineData.stage(myIndex).rampStart = myByte
+                    newValue = rampToEcuUnits(myValue)
+                    If frmGlobal.engineData.stage(myIndex).rampStart <> newValue Then
+                        frmGlobal.engineData.stage(myIndex).rampStart = newValue
                         computeRamp()
                         ans = True
                     End If
                 Case 3
-                    myByte = rampToEcuUnits(myValue)
-                    If frmGlobal.engineData.stage(myIndex).rampEnd <> myByte Then
-                        frmGlobal.engineData.stage(myIndex).rampEnd = myByte
+                    newValue = rampToEcuUnits(myValue)
+                    If frmGlobal.engineData.stage(myIndex).rampEnd <> newValue Then
+                        frmGlobal.engineData.stage(myIndex).rampEnd = newValue
                         computeRamp()
                         ans = True
                     End If
@@ -1682,18 +1682,18 @@ Public Class frmStage
 
             Dim ans As Boolean
             ' The text boxes limit these values to 0..20000, which fits a Short.
-            Dim myByte As Short = firstGearText(myTextIndex).myValue
+            Dim newValue As Short = firstGearText(myTextIndex).myValue
 
             ans = False
             Select Case myTextIndex
                 Case 0
-                    If frmGlobal.engineData.stage(myIndex).firstGearRpm <> myByte Then
-                        frmGlobal.engineData.stage(myIndex).firstGearRpm = myByte
+                    If frmGlobal.engineData.stage(myIndex).firstGearRpm <> newValue Then
+                        frmGlobal.engineData.stage(myIndex).firstGearRpm = newValue
                         ans = True
                     End If
                 Case 1
-                    If frmGlobal.engineData.stage(myIndex).firstGearRpmDrop <> myByte Then
-                        frmGlobal.engineData.stage(myIndex).firstGearRpmDrop = myByte
+                    If frmGlobal.engineData.stage(myIndex).firstGearRpmDrop <> newValue Then
+                        frmGlobal.engineData.stage(myIndex).firstGearRpmDrop = newValue
                         ans = True
                     End If
             End Select
@@ -1809,12 +1809,12 @@ Public Class frmStage
             ' read value in lambda or afr units based on units selected
 
             ' convert to ecu units
-            Dim myByte As Short = lambdaToEcuUnits(closedLoopText.myValue, False)
+            Dim newValue As Short = lambdaToEcuUnits(closedLoopText.myValue, False)
 
             ' loadData passes the same False flag to ecuUnitsToLambda. Both calls must match for
             ' the shown setpoint to round trip.
-            If frmGlobal.engineData.stage(myIndex).closedLoopSetPoint <> myByte Then
-                frmGlobal.engineData.stage(myIndex).closedLoopSetPoint = myByte
+            If frmGlobal.engineData.stage(myIndex).closedLoopSetPoint <> newValue Then
+                frmGlobal.engineData.stage(myIndex).closedLoopSetPoint = newValue
                 com.writeStage(myIndex)
             End If
 
@@ -1825,11 +1825,11 @@ Public Class frmStage
         If setupFlag = False Then
 
             ' convert to ecu units
-            Dim myByte As Short
-            myByte = percentToEcuUnits(digitalOutputText.myValue)
+            Dim newValue As Short
+            newValue = percentToEcuUnits(digitalOutputText.myValue)
 
-            If frmGlobal.engineData.stage(myIndex).digitalOutputPercent <> myByte Then
-                frmGlobal.engineData.stage(myIndex).digitalOutputPercent = myByte
+            If frmGlobal.engineData.stage(myIndex).digitalOutputPercent <> newValue Then
+                frmGlobal.engineData.stage(myIndex).digitalOutputPercent = newValue
                 com.writeStage(myIndex)
 
             End If
