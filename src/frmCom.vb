@@ -128,7 +128,7 @@ Module frmCom
             If number <> 0 Then
                 deviceId = 0
 
-                For i = CUInt(0) To CUInt(UBound(ftList))
+                For i = 0 To UBound(ftList)
 
                     Debug.Print(ftList(i).Description)
 
@@ -460,7 +460,7 @@ Module frmCom
                     readStage = comStatus.wrongSync
                 Else
 
-                    i = CInt(index)
+                    i = index
                     ' The trailing offset comments are payload offsets, which are the byte index
                     ' minus 2.
                     engineData.stage(i).enable = inputData(2) '0      1
@@ -544,7 +544,7 @@ Module frmCom
             Debug.Print("writeStage: command " & CStr(index) & " " & CStr(engineData.stage(index).enable))
 
             If writeStage And inputData(0) = commands.INPUT_COMMAND_OK Then
-                i = CInt(index)
+                i = index
                 ' The reply buffer doubles as the outgoing frame. Its READY byte has already been
                 ' checked, so it can be overwritten.
                 inputData(0) = commands.INPUT_COMMAND_SYNC_1
@@ -1030,7 +1030,7 @@ Module frmCom
                     saveData = comStatus.wrongSync
                 Else
                     ' The reply is 6 bytes: sync, a 16-bit count shown to the user, then the tail.
-                    temp = CUShort(unSignedIntConversion(inputData(2), inputData(3)))
+                    temp = unSignedIntConversion(inputData(2), inputData(3))
                     frmMain.myMsgBox("Data Saved: " & CStr(temp), myMsgBoxType.Ok)
                 End If
             Else

@@ -368,8 +368,6 @@ Public Class frmLoad
 
                 index += bytesToRead
 
-                packetLength = CType(bytesToRead, UShort)
-
                 ' A zero address or zero length marks the end of the file. Only this path sets
                 ' errorCounter nonzero, so every other way out of the loop returns False.
                 If fileAddress = 0 Or fileLenData = 0 Then
@@ -391,7 +389,7 @@ Public Class frmLoad
                     ' Keeps the window painting during the blocking send loop.
                     Application.DoEvents()
 
-                    packetLength = CType(bytesToRead, UInt16)
+                    packetLength = bytesToRead
                     frmCom.sendEcuData(packetData, packetLength)
 
                     writeSuccess = frmCom.getEcuByte(tmpByte)
@@ -403,7 +401,7 @@ Public Class frmLoad
                         ' The controller answers 128 for a written packet. Any other byte stops
                         ' the upload.
                         If tmpByte(0) <> 128 Then
-                            updateInfoText("Write Flash: Error " & Hex(tmpByte(0).ToString))
+                            updateInfoText("Write Flash: Error " & Hex(tmpByte(0)))
                             sentAllFlag = True
                             errorCounter = 0
                         Else
@@ -462,7 +460,7 @@ Public Class frmLoad
     End Function
 
     Private Function LowByte(ByVal data As UShort) As Byte
-        Return data And CType(255, UShort)
+        Return data And 255
     End Function
 
     Private Function HighByte(ByVal data As UShort) As Byte

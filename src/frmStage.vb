@@ -204,7 +204,7 @@ Public Class frmStage
             frmGlobal.saveWindow(windowNumber).open = False
         End If
         ' The window state is saved on every close, including minimized and maximized.
-        frmGlobal.saveWindow(windowNumber).windowState = CInt(Me.WindowState)
+        frmGlobal.saveWindow(windowNumber).windowState = Me.WindowState
 
         ' With overrideDisposeFlag set, the close is cancelled and the form is only hidden, so the
         ' same instance can be shown again through setupWindow.
