@@ -1564,7 +1564,6 @@ Public Class frmConfig
     ''' </summary>
     Private Sub fixLambda()
         Dim myFactor As Single
-        Dim holdValue As Single
 
         Select Case engineData.lambdaFuelType
 
@@ -1597,15 +1596,11 @@ Public Class frmConfig
         End Select
         If engineData.lambdaUnits = DISPLAY_LAMBDA Then
 
-            holdValue = engineData.lambdaRangeHigh / myFactor
-            engineData.lambdaRangeHigh = CShort(holdValue)
-            holdValue = engineData.lambdaRangeLow / myFactor
-            engineData.lambdaRangeLow = CShort(holdValue)
+            engineData.lambdaRangeHigh = CShort(engineData.lambdaRangeHigh / myFactor)
+            engineData.lambdaRangeLow = CShort(engineData.lambdaRangeLow / myFactor)
         Else
-            holdValue = engineData.lambdaRangeHigh * myFactor
-            engineData.lambdaRangeHigh = CShort(holdValue)
-            holdValue = engineData.lambdaRangeLow * myFactor
-            engineData.lambdaRangeLow = CShort(holdValue)
+            engineData.lambdaRangeHigh = CShort(engineData.lambdaRangeHigh * myFactor)
+            engineData.lambdaRangeLow = CShort(engineData.lambdaRangeLow * myFactor)
         End If
 
     End Sub
@@ -1780,10 +1775,7 @@ Public Class frmConfig
     ''' engineData.rpmMult must be a valid index into rpmMultArrayMaster, or this throws.
     ''' </summary>
     Private Sub pickRpmMultIndex()
-        Dim myFactor As String
-
-        myFactor = rpmMultArrayMaster(engineData.rpmMult)
-        rpmMultCombo.SelectedItem = myFactor
+        rpmMultCombo.SelectedItem = rpmMultArrayMaster(engineData.rpmMult)
     End Sub
     ''' <summary>
     ''' Same text lookup into lambdaFuelTypeArrayMaster, but it returns True on any match, even when
@@ -1820,10 +1812,7 @@ Public Class frmConfig
     ''' engineData.lambdaFuelType must be a valid index into lambdaFuelTypeArrayMaster.
     ''' </summary>
     Private Sub pickLambdaFuelTypeIndex()
-        Dim myFuelType As String
-
-        myFuelType = lambdaFuelTypeArrayMaster(engineData.lambdaFuelType)
-        lambdaFuelTypeCombo.SelectedItem = myFuelType
+        lambdaFuelTypeCombo.SelectedItem = lambdaFuelTypeArrayMaster(engineData.lambdaFuelType)
     End Sub
     Private Sub tempUnitComboSelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
         Dim unitsCode As Byte

@@ -53,7 +53,7 @@ Public Class frmDataAcq
     Private Function decodepage(ByVal initTimeFlag As Boolean, ByVal index As Integer) As String
         Dim decodeData As Single
         Dim ScaleData As Single
-        Dim page As Integer
+        Dim i As Integer
         Dim pageData(255) As Single
 
         Dim TimeFlag As Boolean
@@ -62,8 +62,8 @@ Public Class frmDataAcq
         Dim x As Integer
 
         'take the pages value from the global array
-        For page = 0 To 255
-            pageData(page) = dataAcqData(page, index)
+        For i = 0 To 255
+            pageData(i) = dataAcqData(i, index)
         Next
 
         outputString = ""

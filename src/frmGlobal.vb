@@ -804,8 +804,7 @@ Module frmGlobal
     ''' the constructor rather than returning False.
     ''' </summary>
     Public Function FileExists(ByVal FileFullPath As String) As Boolean     'test if the file exists
-        Dim file = New FileInfo(FileFullPath)   'save the file name
-        Return file.Exists                      'get if the file exists
+        Return New FileInfo(FileFullPath).Exists
     End Function
 
     ''' <summary>
@@ -934,7 +933,6 @@ Module frmGlobal
     ''' </summary>
     Public Function temperatureToEcuUnits(ByVal temp As Single) As Short        'converts a temperature to ecu units from screen units
         Dim tempF As Single                                 'needs to be converted to F
-        Dim tempS As Short
 
         ' This reads the current engineData.egtUnits, so the same number converts differently once
         ' the units change.
@@ -947,9 +945,7 @@ Module frmGlobal
         If tempF > 3200 Then tempF = 3200                   'limit to 3200
         If tempF < -3200 Then tempF = -3200
 
-        tempS = CShort(tempF * 10)                         'shift over
-
-        Return tempS
+        Return CShort(tempF * 10)                         'shift over
 
     End Function
 

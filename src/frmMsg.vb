@@ -82,7 +82,7 @@ Public Class frmMsg
             Case myMsgBoxType.Ok
                 myButton(0).Text = "Ok"
                 myButton(0).Visible = True
-            Case myMsgBoxType.YESNO
+            Case myMsgBoxType.YesNo
                 myButton(0).Text = "Yes"
                 myButton(1).Text = "No"
                 myButton(0).Visible = True
