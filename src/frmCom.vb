@@ -1,5 +1,3 @@
-Imports FTD2XX_NET
-Imports FTD2XX_NET.FTDI
 Module frmCom
 
 #Region "VARIABLES"
