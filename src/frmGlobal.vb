@@ -945,7 +945,7 @@ Module frmGlobal
         If tempF > 3200 Then tempF = 3200                   'limit to 3200
         If tempF < -3200 Then tempF = -3200
 
-        Return CShort(tempF * 10)                         'shift over
+        Return CShort(tempF * 10)                          'shift over
 
     End Function
 
